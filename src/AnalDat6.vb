@@ -1,0 +1,3 @@
+Public Class AnalDat6
+
+End Class

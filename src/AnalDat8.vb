@@ -1,0 +1,3 @@
+Public Class AnalDat8
+
+End Class

@@ -1,0 +1,3 @@
+Public Class E3DPlaneCut
+
+End Class

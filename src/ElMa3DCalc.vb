@@ -1,0 +1,3 @@
+Public Class ElMa3DCalc
+
+End Class

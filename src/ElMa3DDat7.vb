@@ -1,0 +1,3 @@
+Public Class ElMa3DDat7
+
+End Class

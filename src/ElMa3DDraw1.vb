@@ -1,0 +1,3 @@
+Public Class ElMa3DDraw1
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ElMa3DPos1
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Elem3Del1
+
+End Class

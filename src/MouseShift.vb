@@ -1,0 +1,3 @@
+Public Class MouseShift
+
+End Class

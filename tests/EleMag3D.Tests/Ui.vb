@@ -1,0 +1,74 @@
+' Test helper: runs a job as the program joins it and answers the message boxes it shows,
+' from a WinForms timer that looks through Application.OpenForms.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Friend Module Ui
+    ' Every message box shown, as "caption|text", and the answers to give, in order (OK when empty).
+    Public Shown As New List(Of String)
+    Public Answers As New Queue(Of MsgBoxResult)
+    Private WithEvents Clock As Timer
+
+    ' Fresh start: a work folder as DirOpen, the model emptied, no messages.
+    Public Function Begin() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), "em3d-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        DirOpen = d : Fm = "" : Fy = ""
+        Nelem = 0 : Npoint = 0 : KdataChange = 0
+        For i As Integer = 0 To 6 : UFileA(i) = "" : Next
+        For i As Integer = 1 To 3 : Koption(i) = 1 : Next
+        Shown.Clear() : Answers.Clear()
+        If Clock Is Nothing Then
+            Clock = New Timer() With {.Interval = 50}
+        End If
+        Clock.Start()
+        Return d
+    End Function
+
+    ' A data file of tests/data copied into the work folder.
+    Public Function Data(ByVal name As String, ByVal dir As String) As String
+        Dim f As String = Path.Combine(dir, name)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name), f, True)
+        Return f
+    End Function
+
+    ' Loads a model the way the program does.
+    Public Sub Load(ByVal f As String)
+        DfileInputU(f)
+        Fm = f
+    End Sub
+
+    ' Lets the message loop run until the condition holds or the time is up.
+    Public Sub WaitFor(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 60)
+        Dim t As Date = Now.AddSeconds(seconds)
+        Do Until done() OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Public Function Said(ByVal part As String) As Boolean
+        Return Shown.Any(Function(m) m.Contains(part))
+    End Function
+
+    Public Function OpenForm(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().LastOrDefault()
+    End Function
+
+    Public Sub CloseAll()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Dispose()
+        Next
+    End Sub
+
+    Private Sub Clock_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Clock.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.GetType().Name <> "MessageBoxForm" Then Continue For
+            Dim text As String = ""
+            For Each fi In f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                If fi.FieldType Is GetType(String) AndAlso fi.GetValue(f) IsNot Nothing AndAlso fi.GetValue(f) <> f.Text Then text &= fi.GetValue(f)
+            Next
+            Shown.Add(f.Text & "|" & text)
+            f.DialogResult = If(Answers.Count > 0, CType(Answers.Dequeue(), DialogResult), DialogResult.OK)
+        Next
+    End Sub
+End Module
