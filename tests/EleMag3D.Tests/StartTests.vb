@@ -2,9 +2,11 @@ Public Class StartTests
     ' Job 1: the main window reads the recent-file list from DirOpen and shows it.
     <Fact>
     Public Sub LoadShowsRecentFiles()
-        File.WriteAllLines(Path.Combine(Application.StartupPath, "ElMa3DUFileA.tmp"), {"/d/a.dat", "/d/b.dat"})
+        Dim list As String = Path.Combine(Application.StartupPath, "ElMa3DUFileA.tmp")
+        File.WriteAllLines(list, {"/d/a.dat", "/d/b.dat"})
         Dim f As New ElMa3DMenu
         f.Show()
+        File.Delete(list)
         Assert.True(f.UseFileA1.Enabled)
         Assert.Equal("1: /d/a.dat", f.UseFileA1.Text)
         Assert.Equal("2: /d/b.dat", f.UseFileA2.Text)
