@@ -2815,12 +2815,8 @@ Module ElMa3DCom
     ' *****  フリーメモリーの調査
     '
     Public Function FreeMemoryGet() As Single
-        ' Reads the Windows counter Memory / Available KBytes, so the result is in kilobytes.
-        Dim pc As New System.Diagnostics.PerformanceCounter
-        pc.CategoryName = "Memory"
-        pc.CounterName = "Available KBytes"
-
-        Return pc.NextValue()
+        ' The available physical memory in kilobytes.
+        Return My.Computer.Info.AvailablePhysicalMemory / 1024
 
     End Function
     '
