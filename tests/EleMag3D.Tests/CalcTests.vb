@@ -69,3 +69,33 @@ Public Class CalcTests
         c.Dispose()
     End Sub
 End Class
+
+Public Class BatchTests
+    ' Job 18: two copies of plates.dat are solved, a missing file is skipped and reported.
+    <Fact>
+    Public Sub SolvesEachFile()
+        Dim d As String = Begin()
+        Dim f1 As String = Data("plates.dat", d)
+        Dim f2 As String = Path.Combine(d, "second.dat")
+        File.Copy(f1, f2)
+        Dim m As New ElMa3DMenu
+        m.Show()
+        DirOpen = d
+        m.MenuCalB.PerformClick()
+        Dim b As ElMa3DCalB = OpenForm(Of ElMa3DCalB)()
+        b.ListBox1.Items.AddRange({f1, Path.Combine(d, "none.dat"), f2})
+        b.Button1.PerformClick()
+        Dim summary As String = Shown.Last()
+        Assert.StartsWith("計算確認|", summary)
+        Assert.Contains(Path.Combine(d, "none.dat"), summary)
+        For Each rep As String In {Path.Combine(d, "plates.rep"), Path.Combine(d, "second.rep")}
+            Assert.Contains(rep, summary)
+            Dim v = CalcTests.NodeValues(rep)
+            For n As Integer = 1 To Npoint
+                Assert.InRange(v(n), 100 * Zdata(n) - 0.01, 100 * Zdata(n) + 0.01)
+            Next
+        Next
+        Assert.True(b.IsDisposed)
+        m.Dispose()
+    End Sub
+End Class
