@@ -1441,4 +1441,9 @@ Aa1:
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         Call CancelTreat()
     End Sub
+    ' The grid binds with AutoSizeColumnsMode None (AllCells throws from Mono's DataGridView while
+    ' binding) and sizes its columns to all cells once each binding is complete.
+    Private Sub DataGrid1_DataBindingComplete(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs) Handles DataGrid1.DataBindingComplete
+        DataGrid1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+    End Sub
 End Class

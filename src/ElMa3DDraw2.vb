@@ -1930,4 +1930,9 @@ Public Class ElMa3DDraw2
         KmouseDchange = 1
         Me.Close()
     End Sub
+    ' The grid binds with AutoSizeColumnsMode None (AllCells throws from Mono's DataGridView while
+    ' binding) and sizes its columns to all cells once each binding is complete.
+    Private Sub DataGrid1_DataBindingComplete(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs) Handles DataGrid1.DataBindingComplete
+        DataGrid1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+    End Sub
 End Class
