@@ -72,3 +72,10 @@ Friend Module Ui
         Next
     End Sub
 End Module
+
+Friend Module Viewer
+    ' Raises the form's Activated event, as returning to it from another window does.
+    Public Sub Activate(ByVal f As Form)
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+    End Sub
+End Module
