@@ -1,0 +1,47 @@
+Public Class MoveTests
+    ' Opens 構造モデルの移動 from the menu on plates.dat, enters the six values and presses 設定.
+    Private Shared Function Move(ByVal m As ElMa3DMenu, ParamArray v() As String) As AnalDat8
+        m.MenuFile6.PerformClick()
+        Dim f As AnalDat8 = OpenForm(Of AnalDat8)()
+        Dim boxes = {f.TextBox1, f.TextBox2, f.TextBox3, f.TextBox4, f.TextBox5, f.TextBox6}
+        For i As Integer = 0 To 5
+            boxes(i).Text = v(i)
+        Next
+        f.Button1.PerformClick()
+        Return f
+    End Function
+
+    ' Job 8: a shift moves every node, a rotation of 90° about z turns x into y, zeros do nothing.
+    <Fact>
+    Public Sub MovesAndRotates()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Dim d As String = Begin()
+        Load(Data("plates.dat", d))
+        Dim x0 = Xdata.Clone(), y0 = Ydata.Clone(), z0 = Zdata.Clone()
+        Dim f As AnalDat8 = Move(m, "0", "0", "0", "0", "0", "0")
+        Assert.True(Said("入力エラー|"))
+        Assert.False(f.IsDisposed)
+        Assert.Equal(0, KdataChange)
+        f.Dispose()
+
+        Answers.Enqueue(MsgBoxResult.No)
+        Move(m, "1", "0", "0", "0", "0", "0")
+        Assert.Equal(1, KdataChange)
+        For n As Integer = 1 To Npoint
+            Assert.Equal(x0(n) + 1.0F, Xdata(n), 5)
+            Assert.Equal(y0(n), Ydata(n))
+            Assert.Equal(z0(n), Zdata(n))
+        Next
+
+        Load(Data("plates.dat", d))
+        Answers.Enqueue(MsgBoxResult.Yes)
+        Move(m, "0", "0", "0", "0", "0", "90")
+        Dim p As Integer = Enumerable.Range(1, Npoint).First(Function(n) x0(n) = 1 And y0(n) = 0)
+        Assert.Equal(0.0F, Xdata(p), 5)
+        Assert.Equal(1.0F, Ydata(p), 5)
+        Assert.Equal(z0(p), Zdata(p), 5)
+        Assert.NotNull(OpenForm(Of AnalDat6)())
+        CloseAll()
+    End Sub
+End Class
