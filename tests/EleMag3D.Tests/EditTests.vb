@@ -45,3 +45,61 @@ Public Class MoveTests
         CloseAll()
     End Sub
 End Class
+
+Public Class DeleteTests
+    ' Job 14: deleting the top layer of plates.dat leaves a consistent smaller model.
+    <Fact>
+    Public Sub DeletesTopLayer()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Dim d As String = Begin()
+        Load(Data("plates.dat", d))
+        Dim z0 = Zdata.Clone()
+        Dim kept As Integer = Enumerable.Range(1, Npoint).Count(Function(n) z0(n) <= 0.75)
+        m.MenuFile11.PerformClick()
+        Dim f As Elem3Del1 = OpenForm(Of Elem3Del1)()
+        f.TextBox1.Text = "16"
+        f.TextBox2.Text = "13"
+        f.Button1.PerformClick()
+        Assert.True(Said("要素削除のデータが正しくありません！"))
+        Assert.Equal(16, Nelem)
+
+        Answers.Enqueue(MsgBoxResult.No)
+        f.TextBox1.Text = "13"
+        f.TextBox2.Text = "16"
+        f.Button1.PerformClick()
+        Assert.True(f.IsDisposed)
+        Assert.Equal(12, Nelem)
+        Assert.Equal(kept, Npoint)
+        Assert.True(Enumerable.Range(1, Npoint).All(Function(n) Zdata(n) <= 0.75F))
+        Assert.Equal(21, NboundP)
+        For i As Integer = 1 To NboundP
+            Assert.Equal(0.0F, Zdata(NrestP(i)))
+            Assert.Equal(0.0F, VdirectP(i, 1))
+        Next
+        Dim num As Integer
+        DataCheck(0, num)
+        Assert.Equal(0, num)
+        Assert.Equal(1, KdataChange)
+        CloseAll()
+    End Sub
+
+    ' Face conditions follow their element: deleting element 1 of layers.dat keeps the top face
+    ' row, now of element 1.
+    <Fact>
+    Public Sub KeepsFaceRowsRenumbered()
+        Begin()
+        Load(Data("layers.dat", DirOpen))
+        Dim f As New Elem3Del1
+        f.Show()
+        f.TextBox1.Text = "1"
+        f.TextBox2.Text = "1"
+        Answers.Enqueue(MsgBoxResult.No)
+        f.Button1.PerformClick()
+        Assert.Equal(1, NboundS)
+        Assert.Equal(1, NrestS(1, 1))
+        Assert.Equal(1, NrestS(1, 2))
+        Assert.Equal(100.0F, VdirectS(1, 1))
+        Assert.Equal(20, Npoint)
+    End Sub
+End Class
