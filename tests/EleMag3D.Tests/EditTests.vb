@@ -103,3 +103,49 @@ Public Class DeleteTests
         Assert.Equal(20, Npoint)
     End Sub
 End Class
+
+Public Class BoundaryPlaneTests
+    ' Sets a fixed value on one outer plane through the form, as the menu opens it.
+    Private Shared Sub SetPlane(ByVal m As ElMa3DMenu, ByVal plane As Integer, ByVal v As String, ByVal answer As MsgBoxResult)
+        m.MenuBoundS.PerformClick()
+        Dim f As ElMa3DDat7 = OpenForm(Of ElMa3DDat7)()
+        f.RadioButton1.Checked = True
+        CType(f.GroupBox2.Controls("RadioButton" & (plane + 2)), RadioButton).Checked = True
+        f.TextBox1.Text = "1"
+        f.TextBox2.Text = v
+        Answers.Enqueue(answer)
+        f.Button1.PerformClick()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    ' Job 10: both plates set as face conditions give the linear potential again.
+    <Fact>
+    Public Sub SetsBothPlates()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Dim d As String = Begin()
+        Load(Data("plates.dat", d))
+        NboundP = 0 : NboundPb = 0
+        ReDim NrestP(0) : ReDim JdirectP(0, 4) : ReDim VdirectP(0, 4)
+        SetPlane(m, 5, "7", MsgBoxResult.No)
+        Assert.Equal(4, NboundS)
+        SetPlane(m, 6, "100", MsgBoxResult.No)
+        Assert.Equal(8, NboundS)
+        For i As Integer = 1 To 8
+            Assert.Equal(If(i <= 4, 2, 1), NrestS(i, 2))
+            Assert.Equal(If(i <= 4, NrestS(i, 1) <= 4, NrestS(i, 1) >= 13), True)
+        Next
+        Dim f As String = Path.Combine(d, "faces.dat")
+        SetPlane(m, 5, "0", MsgBoxResult.Yes)
+        Assert.Equal(8, NboundS)
+        Dim a As AnalDat6 = OpenForm(Of AnalDat6)()
+        a.TextBox1.Text = f
+        a.Button1.PerformClick()
+        CalcTests.Solve(f)
+        Dim v = CalcTests.NodeValues(Path.ChangeExtension(f, ".rep"))
+        For n As Integer = 1 To Npoint
+            Assert.InRange(v(n), 100 * Zdata(n) - 0.01, 100 * Zdata(n) + 0.01)
+        Next
+        CloseAll()
+    End Sub
+End Class
