@@ -43,3 +43,61 @@ Public Class DrawTests
         CloseAll()
     End Sub
 End Class
+
+Public Class DataSetTests
+    ' Job 7's data setting: a right click on a face in データ設定モード opens the chooser, and the
+    ' material stored through ElMa3DDraw2 reaches NumMat.
+    <Fact>
+    Public Sub SetsMaterialOfPickedElement()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Begin()
+        Dim f As ElMa3DDraw = DrawTests.OpenDraw(m)
+        f.CheckBox6.Checked = True
+        Dim p As PictureBox = f.PictureBox1
+        Mouse(p, "OnMouseDown", MouseButtons.Right, p.Width \ 4, p.Height \ 2)
+        Assert.True(KmouseElem > 0)
+        Dim c As ElMa3DDraw1 = OpenForm(Of ElMa3DDraw1)()
+        Assert.NotNull(c)
+        c.RadioButton1.Checked = True
+        c.Button1.PerformClick()
+        Dim g As ElMa3DDraw2 = OpenForm(Of ElMa3DDraw2)()
+        Assert.NotNull(g)
+        Assert.Equal(KmouseElem, CInt(Val(g.DataGrid1.Rows(0).Cells(0).Value)))
+        g.DataGrid1.Rows(0).Cells(1).Value = "2"
+        g.Button1.PerformClick()
+        Assert.Equal(2, NumMat(KmouseElem))
+        Assert.Equal(2, Nmat)
+        CloseAll()
+    End Sub
+
+    ' A Ctrl-rectangle round the whole picture selects its nodes; an empty one selects nothing.
+    <Fact>
+    Public Sub SelectsNodesInRectangle()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Begin()
+        Dim f As ElMa3DDraw = DrawTests.OpenDraw(m)
+        Dim p As PictureBox = f.PictureBox1
+        For Each r In {New Drawing.Rectangle(1, 1, p.Width - 3, p.Height - 3), New Drawing.Rectangle(2, 2, 3, 3)}
+            Raise(f, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.ControlKey))
+            Mouse(p, "OnMouseDown", MouseButtons.Left, r.Left, r.Top)
+            Mouse(p, "OnMouseMove", MouseButtons.Left, r.Right, r.Bottom)
+            Mouse(p, "OnMouseUp", MouseButtons.Left, r.Right, r.Bottom)
+            Assert.Equal(1, KDrawDatMod)
+            Dim c As ElMa3DDraw1 = OpenForm(Of ElMa3DDraw1)()
+            c.RadioButton2.Checked = True
+            c.Button1.PerformClick()
+            If r.Width > 3 Then
+                Assert.True(KAppPoint.Sum() > 0)
+                OpenForm(Of ElMa3DDraw2)().Dispose()
+            Else
+                Assert.True(Said("設定する節点がありません！"))
+                Assert.False(c.IsDisposed)
+                c.Dispose()
+            End If
+            Activate(f)
+        Next
+        CloseAll()
+    End Sub
+End Class

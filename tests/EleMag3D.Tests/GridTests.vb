@@ -1,7 +1,7 @@
 Public Class GridTests
     ' Marks the grid as edited the way a click in it does.
     Friend Shared Sub ClickGrid(ByVal g As DataGridView)
-        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(g, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Mouse(g, "OnMouseUp", MouseButtons.Left, 5, 5)
     End Sub
 
     ' Job 6: the element table shows one row per element, and an edited material is stored.

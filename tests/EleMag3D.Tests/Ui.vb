@@ -13,7 +13,7 @@ Friend Module Ui
         Dim d As String = Path.Combine(Path.GetTempPath(), "em3d-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(d)
         DirOpen = d : Fm = "" : Fy = ""
-        Nelem = 0 : Npoint = 0 : KdataChange = 0
+        Nelem = 0 : Npoint = 0 : KdataChange = 0 : KMenv = 0 : KDrawDatMod = 0
         For i As Integer = 0 To 6 : UFileA(i) = "" : Next
         For i As Integer = 1 To 3 : Koption(i) = 1 : Next
         Shown.Clear() : Answers.Clear()
@@ -76,6 +76,15 @@ End Module
 Friend Module Viewer
     ' Raises the form's Activated event, as returning to it from another window does.
     Public Sub Activate(ByVal f As Form)
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f, {EventArgs.Empty})
+        Raise(f, "OnActivated", EventArgs.Empty)
+    End Sub
+
+    ' Calls a control's protected On... method, as the window system does for a mouse or key event.
+    Public Sub Raise(ByVal c As Control, ByVal name As String, ByVal e As EventArgs)
+        c.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
+    End Sub
+
+    Public Sub Mouse(ByVal c As Control, ByVal name As String, ByVal b As MouseButtons, ByVal x As Integer, ByVal y As Integer)
+        Raise(c, name, New MouseEventArgs(b, 1, x, y, 0))
     End Sub
 End Module
