@@ -57,3 +57,87 @@ Public Class ContourFileTests
         f.Dispose()
     End Sub
 End Class
+
+Public Class OutputTests
+    ' Job 21: the rounded copy is written where the save dialog points; z = 0.5 still reads 50.
+    <Fact>
+    Public Sub RoundsResultFile()
+        Dim d As String = Begin()
+        Dim out As String = Path.Combine(d, "rounded.rep")
+        DialogFiles.Enqueue(out)
+        Answers.Enqueue(MsgBoxResult.Yes)
+        Dim m = PostTests.OpenPost(Function(x) x.MenuPostM, d)
+        Assert.True(Said("ファイル出力理完了|"))
+        Dim v = CalcTests.NodeValues(out)
+        For n As Integer = 1 To Npoint
+            If Zdata(n) = 0.5 Then Assert.Equal(50.0, v(n))
+        Next
+        m.Dispose()
+    End Sub
+
+    ' Job 22: the main values show the title and the maximum table, 電位 100.
+    <Fact>
+    Public Sub ShowsMainValues()
+        Dim d As String = Begin()
+        Answers.Enqueue(MsgBoxResult.No)
+        Dim m = PostTests.OpenPost(Function(x) x.MenuPostKD, d)
+        Dim shownText As String = Shown.Last()
+        Assert.StartsWith("解析結果の主要値表示|plates 2x2x4 0V-100V", shownText)
+        Assert.Contains("＜最大値データ＞", shownText)
+        Assert.Matches("電位, +100,", shownText)
+        m.Dispose()
+    End Sub
+
+    ' Job 20: the vector figure opens, draws, and reads the flux density of node 1.
+    <Fact>
+    Public Sub VectorFigure()
+        Dim d As String = Begin()
+        Dim m = PostTests.OpenPost(Function(x) x.MenuVector, d)
+        Dim f As ElMa3DPos6 = OpenForm(Of ElMa3DPos6)()
+        Assert.NotNull(f.PictureBox1.Image)
+        Dim row As String() = File.ReadAllLines(Path.Combine(d, "plates.rep")).First(Function(l) l.StartsWith(" 1,")).Split(","c)
+        For k As Integer = 1 To 3
+            Assert.Equal(CSng(row(k + 1)), Tu(k))
+        Next
+        Assert.InRange(Tu(3), -8.86E-10, -8.85E-10)
+        CloseAll()
+    End Sub
+
+    ' Job 17: material 1 of plates.dat has volume 1.
+    <Fact>
+    Public Sub ComputesVolume()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Dim d As String = Begin()
+        m.MenuVolume.PerformClick()
+        Dim f As ElMa3DVol = OpenForm(Of ElMa3DVol)()
+        f.TextBox1.Text = Data("plates.dat", d)
+        f.TextBox2.Text = Path.Combine(d, "vol.rep")
+        f.Button1.PerformClick()
+        Dim lines As String() = File.ReadAllLines(Path.Combine(d, "vol.rep"))
+        Dim v As String() = lines(Array.IndexOf(lines, "材料番号、体積") + 1).Split(","c)
+        Assert.Equal(1, CInt(v(0)))
+        Assert.InRange(Val(v(1)), 0.9999, 1.0001)
+        m.Dispose()
+    End Sub
+
+    ' Job 15: the X3D file parses, without fetching its DTD, with one Shape per outer face.
+    <Fact>
+    Public Sub WritesX3D()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        Dim d As String = Begin()
+        m.MenuFile12.PerformClick()
+        Dim f As X3Dout = OpenForm(Of X3Dout)()
+        f.TextBox1.Text = Data("plates.dat", d)
+        f.TextBox2.Text = Path.Combine(d, "plates.x3d")
+        f.Button1.PerformClick()
+        Dim doc As New Xml.XmlDocument() With {.XmlResolver = Nothing}
+        Using r = Xml.XmlReader.Create(Path.Combine(d, "plates.x3d"), New Xml.XmlReaderSettings() With {.DtdProcessing = Xml.DtdProcessing.Ignore})
+            doc.Load(r)
+        End Using
+        Assert.Equal("X3D", doc.DocumentElement.Name)
+        Assert.Equal(40, doc.GetElementsByTagName("Shape").Count)
+        m.Dispose()
+    End Sub
+End Class

@@ -6,6 +6,8 @@ Friend Module Ui
     ' Every message box shown, as "caption|text", and the answers to give, in order (OK when empty).
     Public Shown As New List(Of String)
     Public Answers As New Queue(Of MsgBoxResult)
+    ' The paths to give the file dialogs that a job opens, in order.
+    Public DialogFiles As New Queue(Of String)
     Private WithEvents Clock As Timer
 
     ' Fresh start: a work folder as DirOpen, the model emptied, no messages.
@@ -16,7 +18,7 @@ Friend Module Ui
         Nelem = 0 : Npoint = 0 : KdataChange = 0 : KMenv = 0 : KDrawDatMod = 0
         For i As Integer = 0 To 6 : UFileA(i) = "" : Next
         For i As Integer = 1 To 3 : Koption(i) = 1 : Next
-        Shown.Clear() : Answers.Clear()
+        Shown.Clear() : Answers.Clear() : DialogFiles.Clear()
         If Clock Is Nothing Then
             Clock = New Timer() With {.Interval = 50}
         End If
@@ -62,6 +64,11 @@ Friend Module Ui
 
     Private Sub Clock_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Clock.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.GetType().Name = "DialogForm" AndAlso DialogFiles.Count > 0 Then
+                f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = DialogFiles.Dequeue()
+                ' Clicked after this tick: the dialog may ask a question that the next tick answers.
+                f.BeginInvoke(New MethodInvoker(AddressOf CType(f.AcceptButton, Button).PerformClick))
+            End If
             If f.GetType().Name <> "MessageBoxForm" Then Continue For
             Dim text As String = ""
             For Each fi In f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
