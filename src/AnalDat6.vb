@@ -4,6 +4,18 @@
 ''' </summary>
 Public Class AnalDat6
 
+    ''' <summary>
+    ''' After a change to the model: says what was done, asks whether to write the new data and,
+    ''' on Yes, opens this form to save it.
+    ''' </summary>
+    Friend Shared Sub SaveAsk(ByVal done As String)
+        If MsgBox(done & vbCrLf & "新しい構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
+            InOut = 1
+            Dim f6 As New AnalDat6
+            f6.Show()
+        End If
+    End Sub
+
     Private Sub AnalDat6_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If InOut = 0 Then
             Label1.Text = "解析データファイルの読み込み"

@@ -20,11 +20,7 @@ Public Class AnalDat8
         TmatrixCalA(xs, ys, zs, xr, yr, zr)
         ModelTrans(Npoint, Xdata, Ydata, Zdata)
         KdataChange = 1
-        If MsgBox("構造モデルを移動しました。" & vbCrLf & "新しい構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
-            InOut = 1
-            Dim f6 As New AnalDat6
-            f6.Show()
-        End If
+        AnalDat6.SaveAsk("構造モデルを移動しました。")
         Me.Close()
     End Sub
 

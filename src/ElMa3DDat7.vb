@@ -196,11 +196,7 @@ Public Class ElMa3DDat7
         End If
         KdataChange = 1
 
-        If MsgBox("外表面の境界条件を設定しました。" & vbCrLf & "新しい構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
-            InOut = 1
-            Dim f6 As New AnalDat6
-            f6.Show()
-        End If
+        AnalDat6.SaveAsk("外表面の境界条件を設定しました。")
         Me.Close()
     End Sub
 

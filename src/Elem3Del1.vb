@@ -153,11 +153,7 @@ Public Class Elem3Del1
         KdataChange = 1
 
         '終了
-        If MsgBox("要素を削除しました。" & vbCrLf & "新しい構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
-            InOut = 1
-            Dim f6 As New AnalDat6
-            f6.Show()
-        End If
+        AnalDat6.SaveAsk("要素を削除しました。")
         Me.Close()
     End Sub
 
