@@ -61,14 +61,14 @@ Module ElMa3DCom
     Public Kscreen As Integer
     Public KStage As Integer
     Public Kvalue As Integer
-    Public Mprop As Integer
+    Public Mprop As Integer = 2
     Public Nall As Integer
     Public NboundP As Integer
     Public NboundPb As Integer
     Public NboundS As Integer
     Public NboundSb As Integer
     Public Ndel As Integer
-    Public Ndim As Integer
+    Public Ndim As Integer = 1
     Public NDisp As Integer
     Public NDmatrix As Integer
     Public NelecP As Integer

@@ -42,6 +42,60 @@ Public Class GridTests
         m.Dispose()
     End Sub
 
+    ' Fills the grid from column 1, one space-separated row each, and goes on to the next table.
+    Private Shared Sub Enter(ByVal f As ElMa3DDat2, ByVal rows As String())
+        For r As Integer = 0 To rows.Length - 1
+            Dim v As String() = rows(r).Split(" "c)
+            For c As Integer = 0 To v.Length - 1
+                f.DataGrid1.Rows(r).Cells(c + 1).Value = v(c)
+            Next
+        Next
+        ClickGrid(f.DataGrid1)
+        f.Button1.PerformClick()
+    End Sub
+
+    ' Job 6 from a fresh start, the kind left at 静電界: a one-element model is entered and saved,
+    ' and it reads back and passes the check.
+    <Fact>
+    Public Sub EntersNewModel()
+        Dim d As String = Begin()
+        Dim m As New ElMa3DMenu
+        m.Show()
+        DirOpen = d
+        m.MenuFile1.PerformClick()
+        Dim f1 As ElMa3DDat1 = OpenForm(Of ElMa3DDat1)()
+        f1.TextBox2.Text = "20" : f1.TextBox3.Text = "1" : f1.TextBox4.Text = "1" : f1.TextBox6.Text = "2"
+        f1.Button1.PerformClick()
+        Dim f As ElMa3DDat2 = OpenForm(Of ElMa3DDat2)()
+        Enter(f, {"1 " & String.Join(" ", Enumerable.Range(1, 20))})
+        Enter(f, {"0 0 1", ".5 0 1", "1 0 1", "1 .5 1", "1 1 1", ".5 1 1", "0 1 1", "0 .5 1",
+                  "0 0 .5", "1 0 .5", "1 1 .5", "0 1 .5",
+                  "0 0 0", ".5 0 0", "1 0 0", "1 .5 0", "1 1 0", ".5 1 0", "0 1 0", "0 .5 0"})
+        Assert.Equal("静電界の材料データの入力", f.Label1.Text)
+        Enter(f, {"8.854E-12 0"})
+        Enter(f, {"1 2 1 0", "1 1 1 100"})
+        Assert.True(f.IsDisposed)
+        Answers.Enqueue(MsgBoxResult.Yes)
+        OpenForm(Of ElMa3DDat1)().Button3.PerformClick()
+        Dim a As AnalDat6 = OpenForm(Of AnalDat6)()
+        a.TextBox1.Text = Path.Combine(d, "one.dat")
+        a.Button1.PerformClick()
+        Assert.True(Said("ファイル保存完了"))
+        Nelem = 0 : DataMat(1, 1) = 0 : VdirectS(2, 1) = 0
+        m.MenuFile0.PerformClick()
+        a = OpenForm(Of AnalDat6)()
+        a.TextBox1.Text = Path.Combine(d, "one.dat")
+        a.Button1.PerformClick()
+        Assert.Equal(1, Nelem)
+        Assert.Equal(8.854E-12F, DataMat(1, 1))
+        Assert.Equal(100.0F, VdirectS(2, 1))
+        Assert.Equal(1, JdirectS(2, 1))
+        m.MenuFile8.PerformClick()
+        Assert.True(Said("データＯＫ|"))
+        CloseAll()
+        m.Dispose()
+    End Sub
+
     ' The material table of a magnetostatic model binds.
     <Fact>
     Public Sub MaterialTableBinds()

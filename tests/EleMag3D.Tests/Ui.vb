@@ -12,6 +12,11 @@ Friend Module Ui
 
     ' Fresh start: a work folder as DirOpen, the model emptied, no messages.
     Public Function Begin() As String
+        ' ElMa3DCom as a new run of the program has it: every field cleared, then its initial values.
+        For Each fi In GetType(ElMa3DCom).GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+            If Not fi.IsLiteral Then fi.SetValue(Nothing, If(fi.FieldType.IsValueType, Activator.CreateInstance(fi.FieldType), Nothing))
+        Next
+        GetType(ElMa3DCom).TypeInitializer.Invoke(Nothing, Nothing)
         Dim d As String = Path.Combine(Path.GetTempPath(), "em3d-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(d)
         DirOpen = d : Fm = "" : Fy = ""
