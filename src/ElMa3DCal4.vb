@@ -1,5 +1,5 @@
 ''' <summary>
-''' Runs the whole analysis from the Load event on the UI thread, pumping messages with
+''' Runs the whole analysis from the Shown event on the UI thread, pumping messages with
 ''' Application.DoEvents every 100 elements or 1000 solver rows. Only KindElem 0, 20-node hexahedra,
 ''' is handled; for other kinds the node counts stay 0. The 27-entry tables used with Tr assume
 ''' Ngaus is 3.
@@ -3552,7 +3552,7 @@ Public Class ElMa3DCal4
 
     End Sub
 
-    Private Sub ElMa3DCal4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ElMa3DCal4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Dim janako, dum, stra, strc, strn As String
         Dim i, j, k, jx, mb, mh, iter, kt, ld, mx, nbx As Integer
         Dim le, Fvalue1, ela, NKmaxS As Single
@@ -3561,7 +3561,7 @@ Public Class ElMa3DCal4
         Dim fnt As New System.Drawing.Font("ＭＳ ゴシック", 9)
         Dim brs As System.Drawing.Brush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
 
-        ' The form is shown before the long run so that it can paint.
+        ' Shown comes once the window is on screen, so that it paints during the long run.
         Me.Show()
 
         strn = ""

@@ -39,7 +39,7 @@ Public Class ElMa3DCalB
             Kfinish = 0
             Dim aa As New ElMa3DCal4
             aa.Show()
-            ' An exception inside its Load disposes the form with Kfinish still 0.
+            ' A window closed before the end leaves Kfinish at 0.
             Do While Kfinish = 0 And Not aa.IsDisposed
                 Application.DoEvents()
             Loop

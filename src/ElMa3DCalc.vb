@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Chooses the input data file Fm and the result file Fy, sets NKmax, EpsCalc and KMenv, loads
-''' the model and hands over to ElMa3DCal4, whose Load runs the analysis.
+''' the model and hands over to ElMa3DCal4, whose Shown runs the analysis.
 ''' </summary>
 Public Class ElMa3DCalc
 
@@ -90,7 +90,7 @@ Public Class ElMa3DCalc
             Exit Sub
         End If
         TmpFileOut()
-        ' ElMa3DCal4 runs the whole analysis in its Load, pumping messages as it goes.
+        ' ElMa3DCal4 runs the whole analysis once it is shown, pumping messages as it goes.
         Me.Hide()
         Dim aa As New ElMa3DCal4
         aa.Show()
