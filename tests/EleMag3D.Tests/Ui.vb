@@ -10,7 +10,7 @@ Friend Module Ui
     Public DialogFiles As New Queue(Of String)
     Private WithEvents Clock As Timer
 
-    ' Fresh start: a work folder as DirOpen, the model emptied, no messages.
+    ' Fresh start: the module as the program starts it, a work folder as DirOpen, no messages.
     Public Function Begin() As String
         ' ElMa3DCom as a new run of the program has it: every field cleared, then its initial values.
         For Each fi In GetType(ElMa3DCom).GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
@@ -20,7 +20,6 @@ Friend Module Ui
         Dim d As String = Path.Combine(Path.GetTempPath(), "em3d-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(d)
         DirOpen = d : Fm = "" : Fy = ""
-        Nelem = 0 : Npoint = 0 : KdataChange = 0 : KMenv = 0 : KDrawDatMod = 0
         For i As Integer = 0 To 6 : UFileA(i) = "" : Next
         For i As Integer = 1 To 3 : Koption(i) = 1 : Next
         Shown.Clear() : Answers.Clear() : DialogFiles.Clear()
