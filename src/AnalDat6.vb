@@ -63,11 +63,8 @@ Public Class AnalDat6
         Fm = Fw
         KdataChange = 0
         TmpFileOut()
-        ' UFileAddA looks for the name in slots 2 to 6 only.
-        If UFileA(1) <> Fm Then
-            UFileA(0) = Fm
-            UFileAddA()
-        End If
+        UFileA(0) = Fm
+        UFileAddA()
         KnewUFileA = 1
         Close()
     End Sub

@@ -204,7 +204,7 @@ Public Class ElMa3DCal4
                 kc = kc + 1
             End If
         Next i
-        If kc = 0 Then PrintLine(id, straa)
+        If kc > 0 Then PrintLine(id, straa)
 
         FileClose(id)
         Stop
@@ -227,7 +227,7 @@ Public Class ElMa3DCal4
             k = Kcomp(j)
             straa = Str(j) + ",  " + Str(k)
             For jx = 1 To Ndim
-                straa += ",  " + Str(Lcomp(k))
+                straa += ",  " + Str(Lcomp(Ndim * (k - 1) + jx))
             Next jx
             PrintLine(id, straa)
         Next j
@@ -267,8 +267,8 @@ Public Class ElMa3DCal4
     End Sub
 
     ''' <summary>
-    ''' Eddy loss per material: for elements with DataMat(,2) &gt; 0, the integral of the nodal
-    ''' values times 1/DataMat(,2). TE takes TUvec(Kcomp(node)), which holds |J| only after ResFile4
+    ''' Eddy loss per material: for elements with DataMat(,2) &gt; 0, the integral of the square of
+    ''' the interpolated nodal values times 1/DataMat(,2). TE takes TUvec(Kcomp(node)), which holds |J| only after ResFile4
     ''' has run, so this must follow ResFile4.
     ''' </summary>
     Private Sub EddyPower()
@@ -309,11 +309,12 @@ Public Class ElMa3DCal4
                                 Call ShapeFunc(1, w1, w2, w3)
                                 Call JacobElem(ie, 1, kx, da)
                                 do1 = da * WeightG(jx) * WeightG(jy) * WeightG(jz)
+                                do2 = 0
                                 For i = 1 To 20
                                     '要素内の各節点の渦電流密度を補間
-                                    do2 = Shape(i) * TE(i)
-                                    v1 = v1 + do2 * do2 * do1
+                                    do2 = do2 + Shape(i) * TE(i)
                                 Next i
+                                v1 = v1 + do2 * do2 * do1
                             Next jz
                         Next jy
                     Next jx
@@ -862,6 +863,7 @@ Public Class ElMa3DCal4
                         k = k + 1 '積分点番号
                         Call ShapeFunc(1, w1, w2, w3)
                         Call JacobElem(ie, 0, k, det)
+                        det = det * WeightG(jx) * WeightG(jy) * WeightG(jz)
 
                         ' B is interpolated at the Gauss point, then J × B is added as (Jy Bz - Jz
                         ' By, Jz Bx - Jx Bz, Jx By - Jy Bx).
@@ -876,9 +878,9 @@ Public Class ElMa3DCal4
                         Next jj
 
                         '電磁力
-                        fbuf(1) = fbuf(1) + cmx * cvz - cnx * cvy
-                        fbuf(2) = fbuf(2) + cnx * csu - clx * cvz
-                        fbuf(3) = fbuf(3) + clx * cvy - cmx * csu
+                        fbuf(1) = fbuf(1) + (cmx * cvz - cnx * cvy) * det
+                        fbuf(2) = fbuf(2) + (cnx * csu - clx * cvz) * det
+                        fbuf(3) = fbuf(3) + (clx * cvy - cmx * csu) * det
 
                     Next jz
                 Next jy
@@ -923,21 +925,22 @@ Public Class ElMa3DCal4
                         k = k + 1 '積分点番号
                         Call ShapeFunc(1, w1, w2, w3)
                         Call JacobElem(ie, 0, k, det)
+                        det = det * WeightG(jx) * WeightG(jy) * WeightG(jz)
 
                         csu = 0
                         cvy = 0
                         cvz = 0
                         For j = 1 To 20
                             '要素内の各節点の電界を補間
-                            csu = csu + Dx(j) * Shape(j) * TE(j)
-                            cvy = cvy + Dy(j) * Shape(j) * TE(j)
-                            cvz = cvz + Dz(j) * Shape(j) * TE(j)
+                            csu = csu + Dx(j) * TE(j)
+                            cvy = cvy + Dy(j) * TE(j)
+                            cvz = cvz + Dz(j) * TE(j)
                         Next j
 
                         '電磁力
-                        fbuf(1) = fbuf(1) - qb * csu
-                        fbuf(2) = fbuf(2) - qb * cvy
-                        fbuf(3) = fbuf(3) - qb * cvz
+                        fbuf(1) = fbuf(1) - qb * csu * det
+                        fbuf(2) = fbuf(2) - qb * cvy * det
+                        fbuf(3) = fbuf(3) - qb * cvz * det
 
                     Next jz
                 Next jy
@@ -1067,14 +1070,14 @@ Public Class ElMa3DCal4
                                     Select Case jj
                                         Case 1
                                             '(jωA + gradφ)の計算
-                                            do1 = -Dx(i) * TE(kv + 7) + omg * TE(kv + 2)
-                                            do2 = -Dx(i) * TE(kv + 8) - omg * TE(kv + 1)
+                                            do1 = -Dx(i) * TE(kv + 7) + omg * Shape(i) * TE(kv + 2)
+                                            do2 = -Dx(i) * TE(kv + 8) - omg * Shape(i) * TE(kv + 1)
                                         Case 2
-                                            do1 = -Dy(i) * TE(kv + 7) + omg * TE(kv + 4)
-                                            do2 = -Dy(i) * TE(kv + 8) - omg * TE(kv + 3)
+                                            do1 = -Dy(i) * TE(kv + 7) + omg * Shape(i) * TE(kv + 4)
+                                            do2 = -Dy(i) * TE(kv + 8) - omg * Shape(i) * TE(kv + 3)
                                         Case 3
-                                            do1 = -Dz(i) * TE(kv + 7) + omg * TE(kv + 6)
-                                            do2 = -Dz(i) * TE(kv + 8) - omg * TE(kv + 5)
+                                            do1 = -Dz(i) * TE(kv + 7) + omg * Shape(i) * TE(kv + 6)
+                                            do2 = -Dz(i) * TE(kv + 8) - omg * Shape(i) * TE(kv + 5)
                                     End Select
                                     cuy(2 * jj - 1) = cuy(2 * jj - 1) + do1
                                     cuy(2 * jj) = cuy(2 * jj) + do2
@@ -2300,7 +2303,7 @@ Public Class ElMa3DCal4
                             For j = 1 To np
                                 mi = NNelem(ie, j)
                                 Select Case KindField
-                                    Case 0 : kd = mi
+                                    Case 0 : kd = Kcomp(mi)
                                     Case 2 : kd = Ndim * (Kcomp(mi) - 1) + jc
                                     ' 2*jc-5 maps columns 3, 4 and 5 to offsets 1, 3 and 5, the
                                     ' real parts of Ax, Ay and Az.
@@ -2415,7 +2418,9 @@ Public Class ElMa3DCal4
         Call TimConv(strd, tq)
         stra = "残り " + strd
         pt.Clear(System.Drawing.Color.White)
-        pt.DrawString(stra, New System.Drawing.Font("ＭＳ ゴシック", 9), System.Drawing.Brushes.Black, 1, 1)
+        Dim fnt As New System.Drawing.Font("ＭＳ ゴシック", 9)
+        pt.DrawString(stra, fnt, System.Drawing.Brushes.Black, 1, 1)
+        fnt.Dispose()
         pt.Dispose()
     End Sub
 

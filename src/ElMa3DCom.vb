@@ -264,7 +264,7 @@ Module ElMa3DCom
             ' The first edge runs from the last vertex back to vertex 1.
             x1 = xbuf2(nmax) : y1 = ybuf2(nmax)
             kc = 0
-            For j = 1 To nmax - 1
+            For j = 1 To nmax
                 x2 = xbuf2(j) : y2 = ybuf2(j)
                 AreaCalc(area, x1, y1, x2, y2, xb, yb)
                 If area < epsA Then
@@ -1011,10 +1011,11 @@ Module ElMa3DCom
         '   未使用節点のチェック
 
         ReDim kdbuf(Npoint)
-        ' Every element's 20 node numbers are marked; a node left at 0 belongs to no element.
+        ' Every element's 20 node numbers are marked; a node left at 0 belongs to no element. An
+        ' undefined node number was reported above and marks nothing.
         For i = 1 To Nelem
             For j = 1 To 20
-                kdbuf(NNelem(i, j)) = 1
+                If NNelem(i, j) >= 1 And NNelem(i, j) <= Npoint Then kdbuf(NNelem(i, j)) = 1
             Next
         Next
 
@@ -1034,15 +1035,15 @@ Module ElMa3DCom
 
         ReDim kdbuf(Npoint)
         ' Corner positions (odd 1–7 and 13–19) are marked first. Then any mid-side position (even
-        ' 2–8, 9–12, even 14–20) holding a marked node is reported.
+        ' 2–8, 9–12, even 14–20) holding a marked node is reported. Undefined node numbers are skipped.
         For i = 1 To Nelem
             For j = 1 To 7 Step 2
                 k = NNelem(i, j)
-                If kdbuf(k) = 0 Then kdbuf(k) = 1
+                If k >= 1 AndAlso k <= Npoint AndAlso kdbuf(k) = 0 Then kdbuf(k) = 1
             Next
             For j = 13 To 19 Step 2
                 k = NNelem(i, j)
-                If kdbuf(k) = 0 Then kdbuf(k) = 1
+                If k >= 1 AndAlso k <= Npoint AndAlso kdbuf(k) = 0 Then kdbuf(k) = 1
             Next
 
         Next
@@ -1050,7 +1051,7 @@ Module ElMa3DCom
         For i = 1 To Nelem
             For j = 2 To 8 Step 2
                 k = NNelem(i, j)
-                If kdbuf(k) > 0 Then
+                If k >= 1 AndAlso k <= Npoint AndAlso kdbuf(k) > 0 Then
                     num += 1
                     cerr = "Error" & LTrim(Str(num))
                     abuf(num) = cerr & "  節点番号" & Str(k) & "が頂点と中間節点に使われています！"
@@ -1062,7 +1063,7 @@ Module ElMa3DCom
             Next
             For j = 9 To 12
                 k = NNelem(i, j)
-                If kdbuf(k) > 0 Then
+                If k >= 1 AndAlso k <= Npoint AndAlso kdbuf(k) > 0 Then
                     num += 1
                     cerr = "Error" & LTrim(Str(num))
                     abuf(num) = cerr & "  節点番号" & Str(k) & "が頂点と中間節点に使われています！"
@@ -1074,7 +1075,7 @@ Module ElMa3DCom
             Next
             For j = 14 To 20 Step 2
                 k = NNelem(i, j)
-                If kdbuf(k) > 0 Then
+                If k >= 1 AndAlso k <= Npoint AndAlso kdbuf(k) > 0 Then
                     num += 1
                     cerr = "Error" & LTrim(Str(num))
                     abuf(num) = cerr & "  節点番号" & Str(k) & "が頂点と中間節点に使われています！"
@@ -1286,7 +1287,7 @@ Module ElMa3DCom
                         ErrorDisp(1, num, abuf)
                         Exit Sub
                     End If
-                Else
+                ElseIf kc >= 1 And kc <= Nelem Then
                     ' A flux boundary on a face shared by two elements is an error.
                     If KSelem(kc, ns) > 0 Then
                         num += 1
@@ -3944,6 +3945,7 @@ Module ElMa3DCom
         Next
 
         gr.FillPolygon(hBrush, pt)
+        hBrush.Dispose()
 
         ' kind > 0 adds a black outline.
         If kind > 0 Then
@@ -5885,11 +5887,11 @@ Module ElMa3DCom
         Dim i, j, k As Integer
 
         ' Moves the name in UFileA(0) to the front of the recent list UFileA(1..6). If it already
-        ' sits at 2..6, the entries above it shift down one and cover the old copy; otherwise all
+        ' sits at 1..6, the entries above it shift down one and cover the old copy; otherwise all
         ' shift and entry 6 drops off. Example: [A, B, C] with B added gives [B, A, C].
         j = 0
 
-        For i = 2 To 6
+        For i = 1 To 6
             If UFileA(i) = UFileA(0) Then
                 For k = i - 1 To 0 Step -1
                     UFileA(k + 1) = UFileA(k)

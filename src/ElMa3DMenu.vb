@@ -20,10 +20,13 @@ Public Class ElMa3DMenu
 #End Region
 
     ''' <summary>
-    ''' InOut = 0 is the value the file-load item uses, and the save item uses 1. Fm must be set
-    ''' before AnalDat6 is created.
+    ''' InOut = 0 is the value the file-load item uses, and the save item uses 1. Like that item,
+    ''' it asks first when the model has unsaved changes. Fm must be set before AnalDat6 is created.
     ''' </summary>
     Private Sub UFileAOpen(ByVal i As Integer)
+        Dim DataStore As Integer
+        DataStoreCheck(DataStore)
+        If DataStore = 7 Then Exit Sub
         Fm = UFileA(i)
         InOut = 0
         Dim aa As New AnalDat6

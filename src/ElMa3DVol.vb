@@ -284,7 +284,13 @@ Public Class ElMa3DVol
 
         'ファイルオープン
 
-        Dim writer As StreamWriter = New StreamWriter(Fz)
+        Dim writer As StreamWriter
+        Try
+            writer = New StreamWriter(Fz)
+        Catch
+            MsgBox("計算結果ファイルが開けません！", MsgBoxStyle.OkOnly, "オープンエラー")
+            Exit Sub
+        End Try
 
         writer.WriteLine("＜＜体積の計算結果＞＞")
 
@@ -375,11 +381,14 @@ Public Class ElMa3DVol
             msg = "入力データファイルを読み込めません！"
 
             MsgBox(msg, MsgBoxStyle.OkOnly, "ファイルエラー")
+            Label2.Visible = False
 
             Exit Sub
 
         End If
 
+        ' CalcExe yields to the message loop, so the buttons stay off until the form closes.
+        Button1.Enabled = False : Button2.Enabled = False
         CalcExe()
 
         Dim str2 As String

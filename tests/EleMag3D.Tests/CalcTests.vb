@@ -53,6 +53,41 @@ Public Class CalcTests
         Next
     End Sub
 
+    ' A uniform charge 800 ε between the plates, with the nodes numbered out of order so that the
+    ' solver renumbers them: V = 100 z + 400 z (1 - z), and the Coulomb force is -100 ρ along z.
+    <Fact>
+    Public Sub SolvesCharge()
+        Dim d As String = Begin()
+        Load(Data("plates.dat", d))
+        DataMat(1, 2) = 800 * DataMat(1, 1)
+        Dim renum As Func(Of Integer, Integer) = Function(n) (2 * (n - 1)) Mod Npoint + 1
+        Dim x = Xdata.Clone(), y = Ydata.Clone(), z0 = Zdata.Clone()
+        For n As Integer = 1 To Npoint
+            Xdata(renum(n)) = x(n) : Ydata(renum(n)) = y(n) : Zdata(renum(n)) = z0(n)
+        Next
+        For e As Integer = 1 To Nelem
+            For j As Integer = 1 To 20
+                NNelem(e, j) = renum(NNelem(e, j))
+            Next
+        Next
+        For i As Integer = 1 To NboundP
+            NrestP(i) = renum(NrestP(i))
+        Next
+        Dim f As String = Path.Combine(d, "charge.dat")
+        DfileOutU(f)
+        Solve(f)
+        Dim rep As String = Path.ChangeExtension(f, ".rep")
+        Dim v = NodeValues(rep)
+        For n As Integer = 1 To Npoint
+            Dim z As Double = Zdata(n)
+            Assert.InRange(v(n), 100 * z + 400 * z * (1 - z) - 0.01, 100 * z + 400 * z * (1 - z) + 0.01)
+        Next
+        Dim lines As String() = File.ReadAllLines(rep)
+        Dim force As String() = lines(Array.IndexOf(lines, "＊＊ 電荷部が受けるクーロン力 ＊＊") + 2).Split(","c)
+        Assert.InRange(Val(force(3)), -100 * DataMat(1, 2) * 1.001, -100 * DataMat(1, 2) * 0.999)
+        Assert.InRange(Math.Abs(Val(force(1))) + Math.Abs(Val(force(2))), 0, DataMat(1, 2) * 0.001)
+    End Sub
+
     ' An empty result name or a wrong value stops before any run.
     <Fact>
     Public Sub WrongSettingsRunNothing()

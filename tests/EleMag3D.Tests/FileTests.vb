@@ -41,6 +41,17 @@ Public Class FileTests
         Assert.Equal(16, Nelem)
         Assert.Equal(src, Fm)
         Assert.Equal(src, UFileA(1))
+        ' The first entry reopened keeps the list as it is.
+        m.UseFileA1.PerformClick()
+        OpenForm(Of AnalDat6)().Button1.PerformClick()
+        Assert.Equal(out, UFileA(2))
+        ' With unsaved changes it asks first, as the load item does; No loads nothing.
+        KdataChange = 1
+        Answers.Enqueue(MsgBoxResult.No)
+        m.UseFileA2.PerformClick()
+        Assert.True(Said("データ変更の警告|"))
+        Assert.Null(OpenForm(Of AnalDat6)())
+        Assert.Equal(src, Fm)
         m.Dispose()
     End Sub
 

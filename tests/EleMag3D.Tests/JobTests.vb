@@ -68,6 +68,13 @@ Public Class JobTests
         m.MenuFile8.PerformClick()
         Assert.StartsWith("データエラー|", Shown.Last())
         Assert.Contains("142", Shown.Last())
+        ' An undefined node number and a flux face of an undefined element are reported too.
+        NNelem(1, 1) = 143
+        Nflux = 1 : ReDim KsurfFlux(1, 2) : ReDim Pnorm(1)
+        KsurfFlux(1, 1) = 17 : KsurfFlux(1, 2) = 1
+        m.MenuFile8.PerformClick()
+        Assert.Contains("節点番号 143は定義されていません！", Shown.Last())
+        Assert.Contains("要素番号が 17", Shown.Last())
         m.Dispose()
     End Sub
 

@@ -118,6 +118,13 @@ Public Class OutputTests
         Dim v As String() = lines(Array.IndexOf(lines, "材料番号、体積") + 1).Split(","c)
         Assert.Equal(1, CInt(v(0)))
         Assert.InRange(Val(v(1)), 0.9999, 1.0001)
+        ' An empty output name is reported, and the volume is still shown.
+        m.MenuVolume.PerformClick()
+        f = OpenForm(Of ElMa3DVol)()
+        f.TextBox2.Text = ""
+        f.Button1.PerformClick()
+        Assert.True(Said("オープンエラー|計算結果ファイルが開けません！"))
+        Assert.StartsWith("計算確認|", Shown.Last())
         m.Dispose()
     End Sub
 
