@@ -95,12 +95,10 @@ Public Class ElMa3DDat1
     '  *    要素データの入力    *
     '  **************************
     Private Sub EDatSet()
-        ' Grows NumMat and NNelem from Nelemb to Nelem rows and keeps the old rows. When KindElem
-        ' = 0 each element carries 20 node columns.
+        ' Grows NumMat and NNelem from Nelemb to Nelem rows and keeps the old rows. Each element
+        ' carries 20 node columns, the only element kind that the program handles.
         Dim n, m, kindn As Integer
-        If ElMa3DCom.KindElem = 0 Then
-            kindn = 20
-        End If
+        kindn = 20
         Dim NelemSw(Nelemb) As Single
         '要素の種類
         Dim NNelemSw(Nelemb, kindn) As Single

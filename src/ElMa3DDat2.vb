@@ -769,6 +769,13 @@ Public Class ElMa3DDat2
         ' number) and columns past iheader are ignored.
         jstart = DataGrid1.CurrentCell.ColumnIndex
         istart = DataGrid1.CurrentCell.RowIndex
+        ' In stages 4 to 7 the store below drops the rows marked -1, so the anchor moves up by
+        ' those above it, and the grid is shown again from the packed arrays.
+        If KStage > 3 Then
+            For i = 0 To istart - 1
+                If Val(Dtx.Rows(i)(1)) < 0 Then istart = istart - 1
+            Next i
+        End If
         Inum = istart : Jnum = jstart
         ' Remembers which stage this snapshot belongs to, offset by one. Before any paste KStageP
         ' is 0, so CancelTreat refuses to undo.
@@ -782,8 +789,8 @@ Public Class ElMa3DDat2
                 Call EDatStore()
                 iend = Nelem - 1
                 ' iheader is the last data column: material plus 20 nodes gives 21. For other
-                ' KindElem values it stays 0 and nothing is pasted or saved for the undo.
-                If KindElem = 0 Then iheader = 21
+                ' KindElem values the grid shows the material alone, column 1.
+                If KindElem = 0 Then iheader = 21 Else iheader = 1
             Case 1
                 Call PDatStore()
                 iend = Npoint - 1
@@ -799,6 +806,7 @@ Public Class ElMa3DDat2
                 iheader = 2
             Case 4  '磁気ベクトルポテンシャル拘束点
                 Call BDatStore()
+                If Dtx.Rows.Count > NboundP Then Call BDatDisp()
                 iend = NboundP - 1
                 If KindField < 3 Then
                     ' One node column plus a flag/value pair per component. With Ndim = 3 this is
@@ -809,6 +817,7 @@ Public Class ElMa3DDat2
                 End If
             Case 5  '磁気ベクトルポテンシャル拘束面
                 Call BSDatStore()
+                If Dtx.Rows.Count > NboundS Then Call BSDatDisp()
                 iend = NboundS - 1
                 If KindField < 3 Then
                     ' Element and face columns plus a flag/value pair per component. With Ndim = 3
@@ -819,10 +828,12 @@ Public Class ElMa3DDat2
                 End If
             Case 6  '流出境界面
                 Call HDatStore()
+                If Dtx.Rows.Count > Nflux Then Call HDatDisp()
                 iend = Nflux - 1
                 iheader = 3
             Case 7  '節点電荷
                 Call FDatStore()
+                If Dtx.Rows.Count > NelecP Then Call FDatDisp()
                 iend = NelecP - 1
                 iheader = 2
         End Select
@@ -1213,9 +1224,10 @@ Public Class ElMa3DDat2
                 End If
                 msg = msg & vbCrLf
                 Try : ans = InputBox(msg, "材料番号の一括設定")
-                    ' An empty answer (including Cancel) leaves the Sub at once, so the redisplay
-                    ' at Aa1 is skipped.
-                    If ans = "" Then Exit Sub
+                    ' An empty answer (including Cancel) leaves the Sub while nothing is set yet.
+                    ' After a setting it ends the loop as -1 does, so the table is shown again.
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i0 = Val(ans)
                 Catch : Exit Do
                 End Try
@@ -1228,7 +1240,8 @@ Public Class ElMa3DDat2
 
                 msg = "次に、終了要素番号を入力してください。"
                 Try : ans = InputBox(msg, "材料番号の一括設定")
-                    If ans = "" Then Exit Sub
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i1 = Val(ans)
                 Catch : Exit Do
                 End Try
@@ -1237,7 +1250,8 @@ Public Class ElMa3DDat2
                 End If
                 msg = "最後に、材料番号を入力してください。"
                 Try : ans = InputBox(msg, "材料番号の一括設定")
-                    If ans = "" Then Exit Sub
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i2 = Val(ans)
                 Catch : Exit Do
                 End Try
@@ -1253,6 +1267,8 @@ Public Class ElMa3DDat2
             ' Inum -2, which is clamped to 0 below.
             i1 = i0
         ElseIf KStage = 1 Then 'Point
+            ' Typed coordinates are stored first, as the element branch does.
+            Call PDatStore()
             msg = "座標値に一括掛算する定数値を入力してください。"
             Try : ans = InputBox(msg, "一括定数掛算")
                 If ans = "" Then Exit Sub
@@ -1301,20 +1317,23 @@ Public Class ElMa3DDat2
                 End If
                 msg = msg & vbCrLf
                 Try : ans = InputBox(msg, "一括コピー")
-                    If ans = "" Then Exit Sub
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i0 = Val(ans)
                 Catch : Exit Do
                 End Try
                 If i0 < 0 Then Exit Do
                 msg = "次に、コピー先の開始" & buf0 & "を入力してください。"
                 Try : ans = InputBox(msg, "一括コピー")
-                    If ans = "" Then Exit Sub
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i1 = Val(ans)
                 Catch : Exit Do
                 End Try
                 msg = "最後に、コピー先の終了" & buf0 & "を入力してください。"
                 Try : ans = InputBox(msg, "一括コピー")
-                    If ans = "" Then Exit Sub
+                    If ans = "" And inow = 0 Then Exit Sub
+                    If ans = "" Then Exit Do
                     i2 = Val(ans)
                 Catch : Exit Do
                 End Try

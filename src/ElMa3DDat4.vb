@@ -9,14 +9,15 @@ Public Class ElMa3DDat4
     Dim KindData As Integer
     Dim KSmat As Integer
     Dim KSmatP As Integer
+    Dim KindDataP As Integer
 
     Dim Dtx As New DataTable
 
     Private Sub CancelTreat()
 
-        ' The snapshot belongs to the material shown at paste time. Restoring it onto another
-        ' material would overwrite the wrong data.
-        If KSmat <> KSmatP Then
+        ' The snapshot belongs to the material and the table shown at paste time. Restoring it onto
+        ' another material or table would overwrite the wrong data.
+        If KSmat <> KSmatP Or KindData <> KindDataP Then
             MsgBox("貼り付けた材料番号が異なります！", , "操作エラー")
             Return
         End If
@@ -233,7 +234,7 @@ Public Class ElMa3DDat4
         Inum = X
         Jnum = Y
 
-        KSmatP = KSmat
+        KSmatP = KSmat : KindDataP = KindData
 
         ' The grid is saved into the arrays before the snapshot is taken, so values typed since
         ' the last save are kept. The pasted values reach the arrays only at the next save.

@@ -61,10 +61,10 @@ Public Class ElMa3DDat5
             Case 0 '反転しない場合
                 A1 = AxC(kb)
                 B1 = rb
-            Case -1 '外向きのK軸座標最小複写対象
+            Case Is < 0 '外向きのK軸座標最小複写対象
                 A1 = ElMa3DCom.AxisMin(kb)
                 B1 = 0.5 * rb + 0.5
-            Case 1 '外向きのK軸座標最大複写対象
+            Case Is > 0 '外向きのK軸座標最大複写対象
                 A1 = ElMa3DCom.AxisMax(kb)
                 B1 = 0.5 * rb + 0.5
         End Select
@@ -495,8 +495,8 @@ Public Class ElMa3DDat5
         Dim Xp, Yp, Zp As Single
         Dim RDp, Rdx, rdz As Single
         Dim RDmin As Single
-        ' The merge tolerance is a tenth of the length passed in, applied per axis.
-        RDmin = rlenb * 0.1
+        ' The merge tolerance is a thousandth of the length passed in, applied per axis, as deps.
+        RDmin = rlenb * 0.001
         ' Npoint1+Npoint2 is an upper bound; merged nodes leave the arrays longer than the final
         ' Npoint.
         ElMa3DCom.Npoint = Npoint1 + Npoint2

@@ -56,6 +56,7 @@ Public Class ElMa3DDat9
         ' Material arrays are sized for Nmat1 + Nmat2, the case where no added material matches.
         ' Nmat is lowered again below and grows only for new materials.
         ReDim ElMa3DCom.NNelem(ElMa3DCom.Nelem, 20), ElMa3DCom.NumMat(ElMa3DCom.Nelem), ElMa3DCom.DataMat(ElMa3DCom.Nmat, ElMa3DCom.Mprop), prop(ElMa3DCom.Mprop)
+        ReDim ElMa3DCom.NMdiv(ElMa3DCom.Nmat), ElMa3DCom.KindJdef(ElMa3DCom.Nmat)
         ReDim n2(Nmat2)
 
         If ElMa3DCom.KindField = 1 Or ElMa3DCom.KindField = 2 Then
@@ -76,11 +77,12 @@ Public Class ElMa3DDat9
             For l1 = 1 To ElMa3DCom.Mprop
                 ElMa3DCom.DataMat(k1, l1) = DataMat1(k1, l1)
             Next l1
+            ElMa3DCom.KindJdef(k1) = KindJdef1(k1)
         Next k1
         If ElMa3DCom.KindField = 1 Or ElMa3DCom.KindField = 2 Then
             For k1 = 1 To Nmat1
                 ElMa3DCom.NMdiv(k1) = NMdiv1(k1)
-                For l1 = 1 To NMdiv1m
+                For l1 = 0 To NMdiv1m
                     ElMa3DCom.Rmyu(k1, l1) = Rmyu1(k1, l1)
                     ElMa3DCom.BMat(k1, l1) = BMat1(k1, l1)
                 Next l1
@@ -313,7 +315,7 @@ Public Class ElMa3DDat9
             ReDim Rmyu2(ElMa3DCom.Nmat, ElMa3DCom.NMdivMax), BMat2(ElMa3DCom.Nmat, ElMa3DCom.NMdivMax)
             For k1 = 1 To ElMa3DCom.Nmat
                 NMdiv2(k1) = ElMa3DCom.NMdiv(k1)
-                For l1 = 1 To ElMa3DCom.NMdiv(k1)
+                For l1 = 0 To ElMa3DCom.NMdiv(k1)
                     Rmyu2(k1, l1) = ElMa3DCom.Rmyu(k1, l1)
                     BMat2(k1, l1) = ElMa3DCom.BMat(k1, l1)
                 Next l1
@@ -454,6 +456,7 @@ Public Class ElMa3DDat9
             Application.DoEvents()             ' 1部省略をもとに戻す。'
         End If
         gr.DrawString(ElMa3DCom.Title, fn, bs, 4, 4)
+        fn.Dispose() : bs.Dispose()
         SurfaceDrawC1(gr, ElMa3DCom.KE1, ElMa3DCom.KE2, 1, n1)
 
         Application.DoEvents()  '1部省略をもとに戻す'
@@ -492,7 +495,6 @@ Public Class ElMa3DDat9
         Dim ierr As Integer
         Dim b As System.Exception
         Dim gr As System.Drawing.Graphics
-        gr = PictureBox1.CreateGraphics       ' Graphicｵﾌﾞｼﾞｪｸﾄの生成'
 
         If System.IO.File.Exists(ElMa3DCom.Fm) = True Then              '　ベースファイルのデータ入力'
             ierr = 0
@@ -514,6 +516,8 @@ Public Class ElMa3DDat9
                     End If
                 End If
                 Application.DoEvents()
+                ' Made here, where it is used, so that the exits above leave nothing undisposed.
+                gr = PictureBox1.CreateGraphics       ' Graphicｵﾌﾞｼﾞｪｸﾄの生成'
                 gr.Clear(System.Drawing.Color.White)        ' worlの再作画'
                 DrawExecute(n1, gr)       ' 座標変換と可視面の表示'
                 gr.Dispose()
@@ -535,7 +539,6 @@ Public Class ElMa3DDat9
         Dim ierr As Integer
         Dim b As System.Exception
         Dim gr As System.Drawing.Graphics
-        gr = PictureBox2.CreateGraphics       ' Graphicｵﾌﾞｼﾞｪｸﾄの生成'
 
         If System.IO.File.Exists(ElMa3DCom.Fadd) = True Then              '　追加ファイルのデータ入力'
             ierr = 0
@@ -556,6 +559,8 @@ Public Class ElMa3DDat9
                     End If
                 End If
                 Application.DoEvents()
+                ' Made here, where it is used, so that the exits above leave nothing undisposed.
+                gr = PictureBox2.CreateGraphics       ' Graphicｵﾌﾞｼﾞｪｸﾄの生成'
                 gr.Clear(System.Drawing.Color.White)        ' worlの再作画'
                 DrawExecute(n1, gr)       ' 座標変換と可視面の表示'
                 gr.Dispose()

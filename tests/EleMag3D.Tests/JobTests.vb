@@ -27,6 +27,17 @@ Public Class JobTests
         End Try
     End Sub
 
+    ' Merges f2 into f1 through 構造の合成, joining the nodes at the same place.
+    Private Shared Sub Merge(ByVal m As ElMa3DMenu, ByVal f1 As String, ByVal f2 As String, ByVal answer As MsgBoxResult)
+        m.MenuFile7.PerformClick()
+        Dim f As ElMa3DDat9 = OpenForm(Of ElMa3DDat9)()
+        f.TextBox1.Text = f1
+        f.TextBox2.Text = f2
+        f.RadioButton1.Checked = True
+        Answers.Enqueue(answer)
+        f.Button1.PerformClick()
+    End Sub
+
     ' Job 9: plates.dat and a copy moved up by 1 merge on their shared plane.
     <Fact>
     Public Sub MergesTwoModels()
@@ -39,19 +50,42 @@ Public Class JobTests
             Zdata(n) += 1
         Next
         DfileOutU(f2)
-        m.MenuFile7.PerformClick()
-        Dim f As ElMa3DDat9 = OpenForm(Of ElMa3DDat9)()
-        f.TextBox1.Text = f1
-        f.TextBox2.Text = f2
-        f.RadioButton1.Checked = True
-        Answers.Enqueue(MsgBoxResult.Yes)
-        f.Button1.PerformClick()
+        Merge(m, f1, f2, MsgBoxResult.Yes)
         Assert.Equal(32, Nelem)
         Assert.Equal(261, Npoint)
         Assert.NotNull(OpenForm(Of AnalDat6)())
         Dim num As Integer
         DataCheck(0, num)
         Assert.Equal(0, num)
+        CloseAll()
+    End Sub
+
+    ' Magnetostatic models: the added file's material differs, so the merged model has two, each
+    ' with its own kind and its whole B-H curve from point 0.
+    <Fact>
+    Public Sub MergesMagneticMaterials()
+        Dim m = Menu()
+        Dim d As String = Begin()
+        Load(Data("plates.dat", d))
+        KindField = 2 : Ndim = 3 : Mprop = 3 : NMdivMax = 1
+        ReDim NMdiv(1), KindJdef(1), BMat(1, 1), Rmyu(1, 1), DataMat(1, 3)
+        NMdiv(1) = 1 : BMat(1, 0) = 0.1 : BMat(1, 1) = 1 : Rmyu(1, 0) = 0.001 : Rmyu(1, 1) = 0.002
+        DataMat(1, 3) = 1000
+        Dim f1 As String = Path.Combine(d, "lower.dat")
+        DfileOutU(f1)
+        For n As Integer = 1 To Npoint
+            Zdata(n) += 1
+        Next
+        KindJdef(1) = 2 : BMat(1, 0) = 0.2
+        Dim f2 As String = Path.Combine(d, "upper.dat")
+        DfileOutU(f2)
+        Merge(m, f1, f2, MsgBoxResult.No)
+        Assert.Equal(32, Nelem)
+        Assert.Equal(2, Nmat)
+        Assert.Equal({0, 2}, {KindJdef(1), KindJdef(2)})
+        Assert.Equal({1, 1}, {NMdiv(1), NMdiv(2)})
+        Assert.Equal({0.1F, 0.2F}, {BMat(1, 0), BMat(2, 0)})
+        Assert.Equal(2, NumMat(32))
         CloseAll()
     End Sub
 
@@ -129,6 +163,17 @@ Public Class JobTests
             DataMat(2, j) = DataMat(1, j)
         Next
         Dim num As Integer
+        DataCheck(0, num)
+        Assert.Equal(0, num)
+        ' Two layers growing by 1.1 keep their new nodes apart from the old ones, however close.
+        Load(Data("plates.dat", DirOpen))
+        m.MenuFile10.PerformClick()
+        f = OpenForm(Of ElMa3DDat5)()
+        f.TextBox1.Text = "1.1" : f.TextBox2.Text = "2"
+        f.TextBox3.Text = "0" : f.TextBox4.Text = "0" : f.TextBox5.Text = "0"
+        f.TextBox6.Text = "1"
+        Answers.Enqueue(MsgBoxResult.No)
+        f.Button1.PerformClick()
         DataCheck(0, num)
         Assert.Equal(0, num)
         CloseAll()

@@ -8,6 +8,8 @@ Friend Module Ui
     Public Answers As New Queue(Of MsgBoxResult)
     ' The paths to give the file dialogs that a job opens, in order.
     Public DialogFiles As New Queue(Of String)
+    ' The answers to type into the input boxes that a job shows, in order ("" as Cancel gives).
+    Public Inputs As New Queue(Of String)
     Private WithEvents Clock As Timer
 
     ' Fresh start: the module as the program starts it, a work folder as DirOpen, no messages.
@@ -22,7 +24,7 @@ Friend Module Ui
         DirOpen = d : Fm = "" : Fy = ""
         For i As Integer = 0 To 6 : UFileA(i) = "" : Next
         For i As Integer = 1 To 3 : Koption(i) = 1 : Next
-        Shown.Clear() : Answers.Clear() : DialogFiles.Clear()
+        Shown.Clear() : Answers.Clear() : DialogFiles.Clear() : Inputs.Clear()
         If Clock Is Nothing Then
             Clock = New Timer() With {.Interval = 50}
         End If
@@ -72,6 +74,10 @@ Friend Module Ui
                 f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.GetType() Is GetType(ComboBox)).Text = DialogFiles.Dequeue()
                 ' Clicked after this tick: the dialog may ask a question that the next tick answers.
                 f.BeginInvoke(New MethodInvoker(AddressOf CType(f.AcceptButton, Button).PerformClick))
+            End If
+            If f.GetType() Is GetType(Form) AndAlso Inputs.Count > 0 Then
+                f.Controls.OfType(Of TextBox)().First().Text = Inputs.Dequeue()
+                CType(f.AcceptButton, Button).PerformClick()
             End If
             If f.GetType().Name <> "MessageBoxForm" Then Continue For
             Dim text As String = ""
