@@ -836,12 +836,16 @@ Public Class ElMa3DDraw
                     If e.X > 0 And e.Y > 0 And e.X < (PictureBox1.Width) And e.Y < (PictureBox1.Height) Then
                         Xmb = e.X : Ymb = e.Y
                         Xmouse(1) = Xmb : Ymouse(1) = Ymb
+                        ' A click without a drag leaves both corners here.
+                        Xmouse(2) = Xmb : Ymouse(2) = Ymb
                         KmouseDrag = 1        ' マウスドラッグのフラグ
                     End If
                 End If
             Case MouseButtons.Middle
                 If e.X > 0 And e.Y > 0 And e.X < (PictureBox1.Width) And e.Y < (PictureBox1.Height) Then
                     Xm0 = e.X : Ym0 = e.Y
+                    ' A release before the preview moves pans by nothing.
+                    Xm1 = Xm0 : Ym1 = Ym0
                 End If
             Case MouseButtons.Right  '  右クリックによりマウスに一番近い要素の面番号表示
                 ' Undoes pan and zoom to get bitmap coordinates. Example: DrawRatio 2, Xmove 10,
@@ -892,9 +896,10 @@ Public Class ElMa3DDraw
                             Call DrawFocusRect2()
                             KmouseDrag = 1
                         End If
-                        ' The swaps below keep Xmouse(1) at the smaller value on each axis.
-                        Xmb = e.X : Ymb = e.Y
-                        Xmouse(2) = Xmb : Ymouse(2) = Ymb
+                        ' The frame runs from the press point, kept in Xmb and Ymb, to here. The
+                        ' swaps below keep Xmouse(1) at the smaller value on each axis.
+                        Xmouse(1) = Xmb : Ymouse(1) = Ymb
+                        Xmouse(2) = e.X : Ymouse(2) = e.Y
                         '           始点、終点の大きさの逆転を修正
                         If Xmouse(1) > Xmouse(2) Then
                             work = Xmouse(1)

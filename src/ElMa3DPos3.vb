@@ -1226,7 +1226,7 @@ Public Class ElMa3DPos3
             Dim color1 As New Pen(colorx)
             gr.DrawLine(color1, Xside(1), Yside(1), Xside(3), Yside(3))
         End If
-        If k2 = Ksnum(1) Then ks = 1 Else ks = 2
+        If Ksnumb(k2) = Ksnum(1) Then ks = 1 Else ks = 2
         For i = ks To 2
             Ksnum(i) = Ksnum(i + 1)
             Xside(i) = Xside(i + 1)
@@ -1796,6 +1796,9 @@ Public Class ElMa3DPos3
                             Ymb = e.Y
                             Xmouse(1) = Xmb
                             Ymouse(1) = Ymb
+                            ' A click without a drag leaves both corners here.
+                            Xmouse(2) = Xmb
+                            Ymouse(2) = Ymb
                             KmouseDrag = 1
                         End If
                     End If
@@ -1805,6 +1808,9 @@ Public Class ElMa3DPos3
                     If e.X < PictureBox1.Width And e.Y < PictureBox1.Height Then
                         Xm0 = e.X
                         Ym0 = e.Y
+                        ' A release before the preview moves pans by nothing.
+                        Xm1 = Xm0
+                        Ym1 = Ym0
                     End If
                 End If
             Case MouseButtons.Right
@@ -1847,10 +1853,11 @@ Public Class ElMa3DPos3
                                 DrawFocusRect2()
                                 KmouseDrag = 1
                             End If
-                            Xmb = e.X
-                            Ymb = e.Y
-                            Xmouse(2) = Xmb
-                            Ymouse(2) = Ymb
+                            ' The frame runs from the press point, kept in Xmb and Ymb, to here.
+                            Xmouse(1) = Xmb
+                            Ymouse(1) = Ymb
+                            Xmouse(2) = e.X
+                            Ymouse(2) = e.Y
                             If Xmouse(1) > Xmouse(2) Then
                                 i = Xmouse(1)
                                 Xmouse(1) = Xmouse(2)

@@ -67,7 +67,13 @@ Public Class ElMa3DPos6
         '2.解析結果の節点値 データの先頭を検索する
         Do
             Buffer = fr.ReadLine()
-        Loop Until Buffer = LabStart
+        Loop Until Buffer Is Nothing OrElse Buffer = LabStart
+        ' A file that ends before the header is reported, and no vector is read.
+        If Buffer Is Nothing Then
+            fr.Close()
+            MsgBox("解析結果ファイルを読み込めません！", , "ファイルエラー")
+            Exit Sub
+        End If
         ' Skips the one line that follows the header before the node rows start.
         Buffer = fr.ReadLine()
         '3.解析結果の節点値 読み込む
@@ -863,6 +869,8 @@ Public Class ElMa3DPos6
     ''' </summary>
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         Dim k, KE As Integer
+        ' Activations and redraws that store no view can leave Nstore past the last slot, 8.
+        If Nstore > 8 Then Nstore = 8
         If Nstore > 0 Then
             ' This stays set during the redraw so the restored view is not stored again.
             Kbackward = -1
@@ -968,6 +976,9 @@ Public Class ElMa3DPos6
                             Ymb = e.Y
                             Xmouse(1) = Xmb
                             Ymouse(1) = Ymb
+                            ' A click without a drag leaves both corners here.
+                            Xmouse(2) = Xmb
+                            Ymouse(2) = Ymb
                             KmouseDrag = 1
                         End If
                     End If
@@ -977,6 +988,9 @@ Public Class ElMa3DPos6
                     If e.X < PictureBox1.Width And e.Y < PictureBox1.Height Then
                         Xm0 = e.X
                         Ym0 = e.Y
+                        ' A release before the preview moves pans by nothing.
+                        Xm1 = Xm0
+                        Ym1 = Ym0
                     End If
                 End If
             Case Windows.Forms.MouseButtons.Right
@@ -1024,10 +1038,11 @@ Public Class ElMa3DPos6
                                 Call DrawFocusRect2()
                                 KmouseDrag = 1
                             End If
-                            Xmb = e.X
-                            Ymb = e.Y
-                            Xmouse(2) = Xmb
-                            Ymouse(2) = Ymb
+                            ' The frame runs from the press point, kept in Xmb and Ymb, to here.
+                            Xmouse(1) = Xmb
+                            Ymouse(1) = Ymb
+                            Xmouse(2) = e.X
+                            Ymouse(2) = e.Y
                             If Xmouse(1) > Xmouse(2) Then
                                 x0 = CInt(Xmouse(1))
                                 Xmouse(1) = Xmouse(2)

@@ -7,10 +7,15 @@ Public Class ElMa3DPost
         buf = Fp.ReadLine
         title = Fp.ReadLine
         CalcRes = title
-        ' The results file must contain this marker line.
+        ' The results file must contain this marker line; a file that ends before it is reported.
         Do
             buf = Fp.ReadLine()
-        Loop While buf <> "＜最大値データ＞"
+        Loop Until buf Is Nothing OrElse buf = "＜最大値データ＞"
+        If buf Is Nothing Then
+            Fp.Close()
+            MsgBox("解析結果ファイルを読み込めません！", , "ファイルエラー")
+            Exit Sub
+        End If
         CalcRes = CalcRes + Cr + buf
         Select Case KindField
             Case 2
@@ -51,7 +56,12 @@ Public Class ElMa3DPost
         Maxvalue(4) = 0
         Do
             buf = Fp.ReadLine()
-        Loop While buf <> "＜最大値データ＞"
+        Loop Until buf Is Nothing OrElse buf = "＜最大値データ＞"
+        If buf Is Nothing Then
+            Fp.Close()
+            MsgBox("解析結果ファイルを読み込めません！", , "ファイルエラー")
+            Exit Sub
+        End If
         ' The two lines after the marker are headers, matching the 2 extra lines ResDataKeyDisp
         ' shows.
         buf = Fp.ReadLine
@@ -112,6 +122,7 @@ Public Class ElMa3DPost
             ' open input.
             Fbuf = DirOpen & "ResFileBuf.dat"
             ResFileMakeU(Fy, Fbuf, MaxTolL, MaxTolR)
+            If Not IO.File.Exists(Fbuf) Then Exit Sub
             ' File.Copy without the overwrite flag throws if the target exists, so the old file is
             ' removed first.
             If IO.File.Exists(Fout) = True Then
@@ -141,7 +152,14 @@ Public Class ElMa3DPost
         Do
             buf = fp.ReadLine
             Fs.WriteLine(buf)
-        Loop While buf <> "＊＊ 節点の計算出力 ＊＊"
+        Loop Until buf Is Nothing OrElse buf = "＊＊ 節点の計算出力 ＊＊"
+        ' A file that ends before the node block is reported, and no copy is left.
+        If buf Is Nothing Then
+            fp.Close() : Fs.Close()
+            IO.File.Delete(fxx)
+            MsgBox("解析結果ファイルを読み込めません！", , "ファイルエラー")
+            Exit Sub
+        End If
         buf = fp.ReadLine
         Fs.WriteLine(buf)
         Select Case KindField

@@ -276,7 +276,12 @@ Public Class X3Dout
         ' Loading must finish before DataPrep, which sizes its arrays from Nelem.
         Call TmpFileOut()
         Call DataPrep()
-        Call Fx3dOut2()
+        Try
+            Call Fx3dOut2()
+        Catch ex As Exception
+            MsgBox("X3Dファイルを出力できません！", MsgBoxStyle.OkOnly, "ファイルエラー")
+            Exit Sub
+        End Try
         MsgBox("X3Dファイルを出力しました。", MsgBoxStyle.OkOnly, "ファイル出力完了")
         Me.Close()
     End Sub

@@ -1,4 +1,28 @@
 Public Class DrawTests
+    ' A zoom frame dragged left and up past the press point and back still starts there; a plain
+    ' click leaves both corners where it is; a middle click without a move after a pan pans by
+    ' nothing.
+    Friend Shared Sub DragsKeepTheirStart(ByVal f As Form, ByVal p As PictureBox)
+        Mouse(p, "OnMouseDown", MouseButtons.Left, 100, 100)
+        Mouse(p, "OnMouseMove", MouseButtons.Left, 50, 50)
+        Mouse(p, "OnMouseMove", MouseButtons.Left, 150, 150)
+        Assert.Equal({100.0F, 100.0F, 150.0F, 150.0F}, {Xmouse(1), Ymouse(1), Xmouse(2), Ymouse(2)})
+        Answers.Enqueue(MsgBoxResult.No)
+        Mouse(p, "OnMouseUp", MouseButtons.Left, 150, 150)
+        Mouse(p, "OnMouseDown", MouseButtons.Left, 80, 90)
+        Assert.Equal({80.0F, 90.0F}, {Xmouse(2), Ymouse(2)})
+        Answers.Enqueue(MsgBoxResult.No)
+        Mouse(p, "OnMouseUp", MouseButtons.Left, 80, 90)
+        Dim xmove = f.GetType().GetField("Xmove", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Mouse(p, "OnMouseDown", MouseButtons.Middle, 100, 100)
+        Mouse(p, "OnMouseMove", MouseButtons.Middle, 150, 100)
+        Mouse(p, "OnMouseUp", MouseButtons.Middle, 150, 100)
+        Dim x As Single = xmove.GetValue(f)
+        Mouse(p, "OnMouseDown", MouseButtons.Middle, 200, 200)
+        Mouse(p, "OnMouseUp", MouseButtons.Middle, 200, 200)
+        Assert.Equal(x, CSng(xmove.GetValue(f)))
+    End Sub
+
     ' Opens 構造の作画 from the menu on plates.dat.
     Friend Shared Function OpenDraw(ByVal m As ElMa3DMenu) As ElMa3DDraw
         Load(Data("plates.dat", DirOpen))
@@ -40,6 +64,7 @@ Public Class DrawTests
         Assert.Equal(8, KdrawElem.Sum())
         f.Button10.PerformClick()
         Assert.NotNull(OpenForm(Of MouseShift)())
+        DragsKeepTheirStart(f, f.PictureBox1)
         CloseAll()
     End Sub
 End Class

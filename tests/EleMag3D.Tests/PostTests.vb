@@ -1,13 +1,13 @@
 Public Class PostTests
     ' Opens a post-processing item from the menu on plates.dat and its result file, and presses 設定.
-    Friend Shared Function OpenPost(ByVal item As Func(Of ElMa3DMenu, MenuItem), ByVal d As String) As ElMa3DMenu
+    Friend Shared Function OpenPost(ByVal item As Func(Of ElMa3DMenu, MenuItem), ByVal d As String, Optional ByVal rep As String = Nothing) As ElMa3DMenu
         Dim m As New ElMa3DMenu
         m.Show()
         DirOpen = d
         item(m).PerformClick()
         Dim p As ElMa3DPost = OpenForm(Of ElMa3DPost)()
         p.TextBox1.Text = Data("plates.dat", d)
-        p.TextBox2.Text = Data("plates.rep", d)
+        p.TextBox2.Text = If(rep, Data("plates.rep", d))
         p.Button1.PerformClick()
         Return m
     End Function
@@ -33,6 +33,7 @@ Public Class PostTests
             If Zdata(n) = 0.5 Then Assert.InRange(Tu(n), 49.99F, 50.01F)
         Next
         Assert.NotNull(OpenForm(Of ElMa3DPos3)().PictureBox1.Image)
+        DrawTests.DragsKeepTheirStart(OpenForm(Of ElMa3DPos3)(), OpenForm(Of ElMa3DPos3)().PictureBox1)
         CloseAll()
         m.Dispose()
     End Sub
@@ -100,7 +101,38 @@ Public Class OutputTests
             Assert.Equal(CSng(row(k + 1)), Tu(k))
         Next
         Assert.InRange(Tu(3), -8.86E-10, -8.85E-10)
+        DrawTests.DragsKeepTheirStart(f, f.PictureBox1)
+        ' With a node picked, views are not stored; many returns to the window, then a step back.
+        Mouse(f.PictureBox1, "OnMouseDown", MouseButtons.Right, f.PictureBox1.Width \ 2, f.PictureBox1.Height \ 2)
+        Assert.True(KmousePoint > 0)
+        For i As Integer = 1 To 10
+            Activate(f)
+        Next
+        f.Button6.PerformClick()
         CloseAll()
+        m.Dispose()
+    End Sub
+
+    ' Result files that end before the maximum table or before the node block are reported as
+    ' file errors by the rounding, the main values and the vector figure, and nothing is written.
+    <Fact>
+    Public Sub ShortResultFiles()
+        Dim d As String = Begin()
+        Dim lines As String() = File.ReadAllLines(Data("plates.rep", d))
+        Dim noMax As String = Path.Combine(d, "nomax.rep"), noNodes As String = Path.Combine(d, "nonodes.rep")
+        File.WriteAllLines(noMax, lines.Take(3))
+        File.WriteAllLines(noNodes, lines.TakeWhile(Function(l) l <> "＊＊ 節点の計算出力 ＊＊"))
+        Dim out As String = Path.Combine(d, "rounded.rep")
+        For Each c In {Tuple.Create(noMax, 4), Tuple.Create(noMax, 3), Tuple.Create(noNodes, 3), Tuple.Create(noMax, 2)}
+            Shown.Clear()
+            If c.Item2 = 3 AndAlso c.Item1 = noNodes Then DialogFiles.Enqueue(out) : Answers.Enqueue(MsgBoxResult.Yes)
+            Dim m = PostTests.OpenPost(Function(x) If(c.Item2 = 4, x.MenuPostKD, If(c.Item2 = 3, x.MenuPostM, x.MenuVector)), d, c.Item1)
+            Assert.True(Said("ファイルエラー|解析結果ファイルを読み込めません！"))
+            Assert.False(Said("ファイル出力理完了"))
+            CloseAll()
+            m.Dispose()
+        Next
+        Assert.False(File.Exists(out))
     End Sub
 
     ' Job 17: material 1 of plates.dat has volume 1.
@@ -145,6 +177,13 @@ Public Class OutputTests
         End Using
         Assert.Equal("X3D", doc.DocumentElement.Name)
         Assert.Equal(40, doc.GetElementsByTagName("Shape").Count)
-        m.Dispose()
+        ' An empty output name is reported, and the form stays for another.
+        m.MenuFile12.PerformClick()
+        f = OpenForm(Of X3Dout)()
+        f.TextBox2.Text = ""
+        f.Button1.PerformClick()
+        Assert.True(Said("ファイルエラー|X3Dファイルを出力できません！"))
+        Assert.False(f.IsDisposed)
+        CloseAll()
     End Sub
 End Class
