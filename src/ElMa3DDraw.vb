@@ -189,6 +189,7 @@ Public Class ElMa3DDraw
         amsg = amsg & "    Y座標 " & Str(AxisMin(2)) & "～" & Str(AxisMax(2))
         amsg = amsg & "    Z座標 " & Str(AxisMin(3)) & "～" & Str(AxisMax(3))
         gr.DrawString(amsg, frm, bh, 10, 10)
+        frm.Dispose() : bh.Dispose()
 
         If KdispBound = 0 And KdispLoad = 0 Then
             Call SurfaceDrawC(gr, KE1, KE2, 1)          '   要素立体面の描画（図心方式）
@@ -607,6 +608,7 @@ Public Class ElMa3DDraw
                 gr.DrawString(amsg, frm2, Brushes.Black, xf, yf)
             End If
         End If
+        frm.Dispose() : frm2.Dispose()
 
     End Sub
 
@@ -1238,8 +1240,10 @@ Public Class ElMa3DDraw
             PictureBox1.Size = New Size((Me.ClientSize.Width - 248), Me.ClientSize.Height - 152)
             InitFlag = 2
             KparamChange = 1    '   パラメータ変更フラグをセット
+            Dim picOld As Bitmap = PicImage
             PicImage = New Bitmap(PictureBox1.Width, PictureBox1.Height)
             PictureBox1.Image = PicImage
+            picOld.Dispose()
             Dim gr As Graphics = Graphics.FromImage(PictureBox1.Image)
             Call DrawAreaSet()
             gr.Clear(Color.White)

@@ -734,6 +734,7 @@ Public Class ElMa3DPos3
                     PaintExe(gr, 3, color1, 0)
                 End If
             End If
+            colorx.Dispose()
         Next idiv
     End Sub
     ''' <summary>
@@ -2012,8 +2013,10 @@ Public Class ElMa3DPos3
                     KmouseDrag = 1
                     InitFlag = 0
                     KparamChange = 1
+                    Dim picOld As Bitmap = PicImage
                     PicImage = New Bitmap(PictureBox1.Width, PictureBox1.Height)
                     InitDrawExe()
+                    picOld.Dispose()
                 End If
                 KmouseDrag = 0
             End If

@@ -487,6 +487,7 @@ Public Class ElMa3DPos6
         r2 = 2 * rtx
         pn.DashStyle = Drawing2D.DashStyle.Solid
         gr.DrawEllipse(pn, xcp - rtx, ycp - rtx, r2, r2)
+        pn.Dispose()
         xcp = xcp - rtx
         ' Near the right edge the label is moved left. Its width is estimated as 7 px per
         ' character of the longest value plus 3. For example, with a 10-character value it starts
@@ -1150,6 +1151,7 @@ Public Class ElMa3DPos6
                         End If
                         Call RotateCalc(kxy, Rtheta)
                         If kxy <= 0 Then
+                            gr.Dispose()
                             Exit Sub
                         End If
                         ' The model is tilted by the eye elevation, turned about Z, then tilted
@@ -1283,6 +1285,7 @@ Public Class ElMa3DPos6
         gr.DrawString(StrBuf, fontB, brush, 20, 80)
         ' The bitmap is always printed at 600×450, whatever the box size.
         gr.DrawImage(PictureBox1.Image, 20, 100, 600, 450)
+        fontA.Dispose() : fontB.Dispose() : brush.Dispose()
         gr.Dispose()
     End Sub
 
