@@ -25,6 +25,21 @@ Public Class CalcTests
         Return c
     End Function
 
+    ' Writes the model in memory to name.dat in d, solves it from the menu and returns the path of
+    ' the result file. The first fixed values of every face row are set to 0 first, as on the layers'
+    ' top and bottom.
+    Private Shared Function SolveModel(ByVal d As String, ByVal name As String, Optional ByVal fixed As Integer = 0) As String
+        For i As Integer = 1 To NboundS
+            For k As Integer = 1 To fixed
+                JdirectS(i, k) = 1 : VdirectS(i, k) = 0
+            Next
+        Next
+        Dim f As String = Path.Combine(d, name & ".dat")
+        DfileOutU(f)
+        Solve(f)
+        Return Path.ChangeExtension(f, ".rep")
+    End Function
+
     ' Job 16: plates.dat solves to the linear potential 100 z.
     <Fact>
     Public Sub SolvesPlates()
@@ -73,10 +88,7 @@ Public Class CalcTests
         For i As Integer = 1 To NboundP
             NrestP(i) = renum(NrestP(i))
         Next
-        Dim f As String = Path.Combine(d, "charge.dat")
-        DfileOutU(f)
-        Solve(f)
-        Dim rep As String = Path.ChangeExtension(f, ".rep")
+        Dim rep As String = SolveModel(d, "charge")
         Dim v = NodeValues(rep)
         For n As Integer = 1 To Npoint
             Dim z As Double = Zdata(n)
@@ -86,6 +98,46 @@ Public Class CalcTests
         Dim force As String() = lines(Array.IndexOf(lines, "＊＊ 電荷部が受けるクーロン力 ＊＊") + 2).Split(","c)
         Assert.InRange(Val(force(3)), -100 * DataMat(1, 2) * 1.001, -100 * DataMat(1, 2) * 0.999)
         Assert.InRange(Math.Abs(Val(force(1))) + Math.Abs(Val(force(2))), 0, DataMat(1, 2) * 0.001)
+    End Sub
+
+    ' Magnetostatic layers, Jx = 1E6 A/m² in the lower one, A fixed at 0 on top and bottom:
+    ' Ax(0.5) = μ J / 16, and the Lorentz force on the lower layer is μ J² / 16 along z.
+    <Fact>
+    Public Sub SolvesCurrentForce()
+        Dim d As String = Begin()
+        Load(Data("layers.dat", d))
+        KindField = 2 : Ndim = 3 : Mprop = 3 : NMdivMax = 1
+        ReDim NMdiv(2), KindJdef(2), BMat(2, 1), Rmyu(2, 1), DataMat(2, 3)
+        For m As Integer = 1 To 2
+            NMdiv(m) = 1 : BMat(m, 1) = 10 : Rmyu(m, 0) = 4.0E-7 * Math.PI : Rmyu(m, 1) = Rmyu(m, 0)
+        Next
+        DataMat(1, 1) = 1000000.0
+        Dim lines As String() = File.ReadAllLines(SolveModel(d, "current", 3))
+        Dim force As String() = lines(Array.IndexOf(lines, "＊＊ 電流部が受けるローレンツ力 ＊＊") + 2).Split(","c)
+        Dim fz As Double = 4.0E-7 * Math.PI * 1.0E+12 / 16
+        Assert.InRange(Val(force(3)), fz * 0.999, fz * 1.001)
+    End Sub
+
+    ' The layers at 1 Hz: Jx = 1E6 A/m² in the lower one, σ = 1000 S/m in the upper one, far thinner
+    ' than the skin depth. The eddy density is ω σ A of the static field, ω σ μ J (1 - z) / 8, and
+    ' the loss ω² σ (μ J / 8)² / 24.
+    <Fact>
+    Public Sub SolvesEddyCurrent()
+        Dim d As String = Begin()
+        Load(Data("layers.dat", d))
+        KindField = 3 : Ndim = 8 : Mprop = 5 : Cycle = 1
+        ReDim KindJdef(2), DataMat(2, 5)
+        DataMat(1, 1) = 4.0E-7 * Math.PI : DataMat(2, 1) = DataMat(1, 1)
+        DataMat(1, 3) = 1000000.0
+        DataMat(2, 2) = 1000.0
+        Dim lines As String() = File.ReadAllLines(SolveModel(d, "eddy", 4))
+        Dim a As Double = 4.0E-7 * Math.PI * 1000000.0 / 8, w As Double = 2 * Math.PI
+        Dim j0 As Integer = Array.IndexOf(lines, "出力３") + 2
+        For n As Integer = 1 To Npoint
+            If Zdata(n) = 0.75 Then Assert.InRange(Val(lines(j0 + n - 1).Split(","c)(4)), w * 1000 * a / 4 * 0.995, w * 1000 * a / 4 * 1.005)
+        Next
+        Dim loss As Double = Val(lines(Array.IndexOf(lines, "＊＊ 材料別の渦電力 ＊＊") + 2).Split(","c)(1))
+        Assert.InRange(loss, w * w * 1000 * a * a / 24 * 0.995, w * w * 1000 * a * a / 24 * 1.005)
     End Sub
 
     ' An empty result name or a wrong value stops before any run.
