@@ -123,10 +123,14 @@ Public Class OutputTests
         File.WriteAllLines(noMax, lines.Take(3))
         File.WriteAllLines(noNodes, lines.TakeWhile(Function(l) l <> "＊＊ 節点の計算出力 ＊＊"))
         Dim out As String = Path.Combine(d, "rounded.rep")
-        For Each c In {Tuple.Create(noMax, 4), Tuple.Create(noMax, 3), Tuple.Create(noNodes, 3), Tuple.Create(noMax, 2)}
+        Dim mainValues As Func(Of ElMa3DMenu, MenuItem) = Function(x) x.MenuPostKD
+        Dim rounding As Func(Of ElMa3DMenu, MenuItem) = Function(x) x.MenuPostM
+        Dim vectors As Func(Of ElMa3DMenu, MenuItem) = Function(x) x.MenuVector
+        For Each c In {Tuple.Create(mainValues, noMax), Tuple.Create(rounding, noMax), Tuple.Create(rounding, noNodes), Tuple.Create(vectors, noMax)}
             Shown.Clear()
-            If c.Item2 = 3 AndAlso c.Item1 = noNodes Then DialogFiles.Enqueue(out) : Answers.Enqueue(MsgBoxResult.Yes)
-            Dim m = PostTests.OpenPost(Function(x) If(c.Item2 = 4, x.MenuPostKD, If(c.Item2 = 3, x.MenuPostM, x.MenuVector)), d, c.Item1)
+            ' Only the file with the maximum table reaches the save dialog of the rounding.
+            If c.Item2 = noNodes Then DialogFiles.Enqueue(out) : Answers.Enqueue(MsgBoxResult.Yes)
+            Dim m = PostTests.OpenPost(c.Item1, d, c.Item2)
             Assert.True(Said("ファイルエラー|解析結果ファイルを読み込めません！"))
             Assert.False(Said("ファイル出力理完了"))
             CloseAll()
