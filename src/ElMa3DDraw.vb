@@ -1005,7 +1005,7 @@ Public Class ElMa3DDraw
                         If posi > 0 Then '   視線周りの回転
                             ' Elevation of the eye above the model, in degrees, from the eye
                             ' height and the eye distance.
-                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / 3.1415929794311523
+                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / 3.141593F
                             ' The model is tilted so the line of sight lies on the Z axis, turned
                             ' by jdraw about Z, then tilted back, which turns it about the line of
                             ' sight. The order of the three products must stay as it is.

@@ -2108,9 +2108,9 @@ Public Class ElMa3DPos3
 
     End Sub
 
-    Private Sub ElMa3DPos2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Xmouse = New Single(2) {}
-        Ymouse = New Single(2) {}
+    Private Sub ElMa3DPos3_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ReDim Xmouse(2)
+        ReDim Ymouse(2)
         ' Both arrays are sized once; IsoDraw writes indexes 0 to NDisp.
         ReDim Zstd(NDisp)
         ReDim Kstd(NDisp)

@@ -52,7 +52,7 @@ Public Class ElMa3DPos6
         Dim LabStart As String
         Dim DataArray() As String
         Dim j, n As Integer
-        Dim fr As IO.StreamReader = New IO.StreamReader(fxx)
+        Dim fr As New IO.StreamReader(fxx)
         ' The header line to search for depends on the field kind and on Kvalue. It must match the
         ' whole line exactly.
         If KindField < 2 Then
@@ -81,7 +81,7 @@ Public Class ElMa3DPos6
             For j = 1 To Npoint
                 n = 3 * j - 2
                 Buffer = fr.ReadLine()
-                DataArray = Buffer.Split(CChar(",")) 'データをコンマで分離
+                DataArray = Buffer.Split(","c) 'データをコンマで分離
                 Tu(n) = CSng(DataArray(2))
                 Tu(n + 1) = CSng(DataArray(3))
                 Tu(n + 2) = CSng(DataArray(4))
@@ -90,7 +90,7 @@ Public Class ElMa3DPos6
             For j = 1 To Npoint
                 n = 3 * j - 2
                 Buffer = fr.ReadLine()
-                DataArray = Buffer.Split(CChar(",")) 'データをコンマで分離
+                DataArray = Buffer.Split(","c) 'データをコンマで分離
                 Tu(n) = CSng(DataArray(1))
                 Tu(n + 1) = CSng(DataArray(2))
                 Tu(n + 2) = CSng(DataArray(3))
@@ -147,9 +147,9 @@ Public Class ElMa3DPos6
             ' shaft is handled apart to avoid dividing by zero.
             If dx12 <> 0 Then
                 If dx12 > 0 Then
-                    rtan1 = CSng(System.Math.Atan(dy12 / dx12))
+                    rtan1 = Math.Atan(dy12 / dx12)
                 Else
-                    rtan1 = CSng(3.141593F + System.Math.Atan(dy12 / dx12))
+                    rtan1 = 3.141593F + Math.Atan(dy12 / dx12)
                 End If
             Else
                 If dy12 >= 0 Then
@@ -160,15 +160,15 @@ Public Class ElMa3DPos6
             End If
             ' Each head stroke is 0.3 × shaft length × Carrow. For example, a 50 px shaft with
             ' Carrow 1 gets 15 px strokes. A zero-length shaft draws only points.
-            rvec = CSng(CSng(System.Math.Sqrt(dx12 * dx12 + dy12 * dy12)) * 0.3 * Carrow)
+            rvec = CSng(Math.Sqrt(dx12 * dx12 + dy12 * dy12)) * 0.3 * Carrow
             For k = 1 To 2
                 If k = 1 Then
                     rarr = rtan1 + PI6
                 Else
                     rarr = rtan1 - PI6
                 End If
-                rx3 = CSng(rx2 + rvec * System.Math.Cos(rarr))
-                ry3 = CSng(ry2 + rvec * System.Math.Sin(rarr))
+                rx3 = rx2 + rvec * Math.Cos(rarr)
+                ry3 = ry2 + rvec * Math.Sin(rarr)
                 gr.DrawLine(pn, rx2, ry2, rx3, ry3)
             Next k
         Next j
@@ -199,7 +199,7 @@ Public Class ElMa3DPos6
                     For m = 1 To 3
                         ' Squared lengths are compared, so only one square root is needed, after
                         ' the loop.
-                        distL = CSng(distL + Math.Pow(Tu(i + m), 2))
+                        distL = distL + Tu(i + m) ^ 2
                     Next m
                     If distL > deltamax Then
                         deltamax = distL
@@ -210,12 +210,12 @@ Public Class ElMa3DPos6
         ' If every vector is zero, the scale falls back to 1 and nothing is divided by zero.
         If deltamax > 0 Then
             '２ベクトル表示倍率計算 対角軸長さ
-            deltamax = CSng(Math.Sqrt(deltamax))
+            deltamax = Math.Sqrt(deltamax)
             rlen = 0
             For m = 1 To 3
-                rlen = CSng(rlen + Math.Pow(AxisMax(m) - AxisMin(m), 2))
+                rlen = rlen + (AxisMax(m) - AxisMin(m)) ^ 2
             Next m
-            rlen = CSng(Math.Sqrt(rlen))
+            rlen = Math.Sqrt(rlen)
             ' For example, with diagonal 10, deltamax 2 and dratio 0.052, dispmag is 0.26. The
             ' longest arrow is then 0.52, which is 0.052 × 10.
             dispmag = dratio / (deltamax / rlen)
@@ -523,7 +523,7 @@ Public Class ElMa3DPos6
                 ycp = r2 - rtx - 54
             End If
         End If
-        r2 = CSng(Math.Sqrt(Math.Pow(Disp(1), 2) + Math.Pow(Disp(2), 2) + Math.Pow(Disp(3), 2)))
+        r2 = Math.Sqrt(Disp(1) ^ 2 + Disp(2) ^ 2 + Disp(3) ^ 2)
 
         Select Case KindField
             Case 0
@@ -1156,7 +1156,7 @@ Public Class ElMa3DPos6
                         End If
                         ' The model is tilted by the eye elevation, turned about Z, then tilted
                         ' back. The turn therefore happens about the line of sight.
-                        EyeAngle = CSng(Math.Atan(Eyeh / Rlenmodel) * 180 / 3.141593F)
+                        EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / 3.141593F
                         Call TmatrixCalE(90 - EyeAngle, 0, 0, TransMat)
                         Call TmatrixCalD(0, 0, Rtheta, Kbuf)
                         '回転行列の直交行列化
