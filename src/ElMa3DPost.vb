@@ -5,8 +5,8 @@ Public Class ElMa3DPost
         Dim Fp As New IO.StreamReader(Fy)
         ' The first line is skipped and the second line is shown as the title.
         buf = Fp.ReadLine
-        title = Fp.ReadLine
-        CalcRes = title
+        Title = Fp.ReadLine
+        CalcRes = Title
         ' The results file must contain this marker line; a file that ends before it is reported.
         Do
             buf = Fp.ReadLine()
