@@ -59,7 +59,7 @@ Public Class ElMa3DDat1
         ' Uses the same copy, ReDim and copy-back steps as BDatSet, for surface boundaries. NrestS
         ' always keeps both of its columns, whatever kindd is.
         Dim n, l, kindd As Integer
-        Dim LrestSw(ElMa3DCom.NboundSb, 2) As Integer '面の構成節点
+        Dim NrestSw(ElMa3DCom.NboundSb, 2) As Integer '面の構成節点
         Dim JdirectSw(ElMa3DCom.NboundSb, 4) As Integer '拘束方向のフラグ配列
         Dim VdirectSw(ElMa3DCom.NboundSb, 4) As Single '固定節点数の拘束量
         '配列の引渡し
@@ -69,8 +69,8 @@ Public Class ElMa3DDat1
             kindd = 4
         End If
         For n = 1 To ElMa3DCom.NboundSb
-            LrestSw(n, 1) = ElMa3DCom.NrestS(n, 1)
-            LrestSw(n, 2) = ElMa3DCom.NrestS(n, 2)
+            NrestSw(n, 1) = ElMa3DCom.NrestS(n, 1)
+            NrestSw(n, 2) = ElMa3DCom.NrestS(n, 2)
             For l = 1 To kindd
                 JdirectSw(n, l) = ElMa3DCom.JdirectS(n, l) '拘束方向のコード
                 VdirectSw(n, l) = ElMa3DCom.VdirectS(n, l) '固定節点の拘束量
@@ -82,8 +82,8 @@ Public Class ElMa3DDat1
         ReDim ElMa3DCom.VdirectS(ElMa3DCom.NboundS, 4)
         '配列の引戻し
         For n = 1 To ElMa3DCom.NboundSb
-            ElMa3DCom.NrestS(n, 1) = LrestSw(n, 1)
-            ElMa3DCom.NrestS(n, 2) = LrestSw(n, 2)
+            ElMa3DCom.NrestS(n, 1) = NrestSw(n, 1)
+            ElMa3DCom.NrestS(n, 2) = NrestSw(n, 2)
             For l = 1 To kindd
                 ElMa3DCom.JdirectS(n, l) = JdirectSw(n, l)
                 ElMa3DCom.VdirectS(n, l) = VdirectSw(n, l)
@@ -98,12 +98,11 @@ Public Class ElMa3DDat1
         ' Grows NumMat and NNelem from Nelemb to Nelem rows and keeps the old rows. Each element
         ' carries 20 node columns, the only element kind that the program handles.
         Dim n, m, kindn As Integer
-        kindn = 20
-        Dim NelemSw(Nelemb) As Single
-        '要素の種類
-        Dim NNelemSw(Nelemb, kindn) As Single
+        kindn = 20 '要素の種類
+        Dim NumMatSw(Nelemb) As Integer
+        Dim NNelemSw(Nelemb, kindn) As Integer
         For n = 1 To Nelemb
-            NelemSw(n) = ElMa3DCom.NumMat(n)
+            NumMatSw(n) = ElMa3DCom.NumMat(n)
             For m = 1 To kindn
                 NNelemSw(n, m) = ElMa3DCom.NNelem(n, m)
             Next
@@ -111,9 +110,9 @@ Public Class ElMa3DDat1
         ReDim ElMa3DCom.NNelem(ElMa3DCom.Nelem, kindn)
         ReDim ElMa3DCom.NumMat(ElMa3DCom.Nelem)
         For n = 1 To Nelemb
-            ElMa3DCom.NumMat(n) = CInt(NelemSw(n))
+            ElMa3DCom.NumMat(n) = NumMatSw(n)
             For m = 1 To kindn
-                ElMa3DCom.NNelem(n, m) = CInt(NNelemSw(n, m))
+                ElMa3DCom.NNelem(n, m) = NNelemSw(n, m)
             Next
         Next
     End Sub
@@ -124,17 +123,17 @@ Public Class ElMa3DDat1
     Private Sub FDatSet()
         ' Grows KelecP and QelecP from NelecPb to NelecP entries and keeps the old ones.
         Dim n As Integer
-        Dim nfw(ElMa3DCom.NelecPb) As Integer
-        Dim QelecWork(ElMa3DCom.NelecPb) As Single
+        Dim KelecPw(ElMa3DCom.NelecPb) As Integer
+        Dim QelecPw(ElMa3DCom.NelecPb) As Single
         For n = 1 To ElMa3DCom.NelecPb
-            nfw(n) = ElMa3DCom.KelecP(n)
-            QelecWork(n) = ElMa3DCom.QelecP(n)
+            KelecPw(n) = ElMa3DCom.KelecP(n)
+            QelecPw(n) = ElMa3DCom.QelecP(n)
         Next
         ReDim ElMa3DCom.KelecP(ElMa3DCom.NelecP)
         ReDim ElMa3DCom.QelecP(ElMa3DCom.NelecP)
         For n = 1 To ElMa3DCom.NelecPb
-            ElMa3DCom.KelecP(n) = nfw(n)
-            ElMa3DCom.QelecP(n) = QelecWork(n)
+            ElMa3DCom.KelecP(n) = KelecPw(n)
+            ElMa3DCom.QelecP(n) = QelecPw(n)
         Next
     End Sub
 
@@ -255,13 +254,13 @@ Public Class ElMa3DDat1
           ElMa3DCom.NelecPb <> ElMa3DCom.NelecP Then
             ElMa3DCom.KdataChange = 1
         End If
-        Dim Angu As Single
+        Dim Cyclew As Single
         '  ***************************
         '  *   ベクトルの正弦波周波数  *
         '  ***************************
-        Angu = ElMa3DCom.Cycle
+        Cyclew = ElMa3DCom.Cycle
         ElMa3DCom.Cycle = CSng(Val(Me.TextBox9.Text))
-        If Angu <> ElMa3DCom.Cycle Then
+        If Cyclew <> ElMa3DCom.Cycle Then
             ElMa3DCom.KdataChange = 1
         End If
         '  ***************************
