@@ -24,7 +24,7 @@ Public Class ElMa3DDat2
         buf = "" : bufk = ""
         ' KindField 3 has four components (Ax, Ay, Az and the potential). Otherwise the component
         ' count is Ndim.
-        If KindField < 3 Then jend = ElMa3DCom.Ndim Else jend = 4
+        If KindField < 3 Then jend = Ndim Else jend = 4
         Select Case KindField
             Case 0
                 Label1.Text = "電位固定･非固定の節点の入力"
@@ -140,7 +140,7 @@ Public Class ElMa3DDat2
         Dim dtNew As New DataTable
 
         buf = "" : bufk = ""
-        If KindField < 3 Then jend = ElMa3DCom.Ndim Else jend = 4
+        If KindField < 3 Then jend = Ndim Else jend = 4
         Select Case KindField
             Case 0
                 Label1.Text = "電位固定･非固定の面の入力"
@@ -187,8 +187,8 @@ Public Class ElMa3DDat2
             Dim drow As DataRow
             drow = dtNew.NewRow
             drow(0) = Str(i)
-            drow(1) = Str(ElMa3DCom.NrestS(i, 1))
-            drow(2) = Str(ElMa3DCom.NrestS(i, 2))
+            drow(1) = Str(NrestS(i, 1))
+            drow(2) = Str(NrestS(i, 2))
             For idim = 1 To jend
                 ' The face table has an extra face-number column, so the pairs start one column
                 ' later. Component 1 uses columns 3 and 4.
@@ -211,9 +211,9 @@ Public Class ElMa3DDat2
         inum1 = 0
         For i = 1 To NboundS
             inow = i - 1
-            ElMa3DCom.NrestS(i, 1) = Val(Dtx.Rows(inow)(1))
-            If ElMa3DCom.NrestS(i, 1) >= 0 Then inum1 = inum1 + 1
-            ElMa3DCom.NrestS(i, 2) = Val(Dtx.Rows(inow)(2))
+            NrestS(i, 1) = Val(Dtx.Rows(inow)(1))
+            If NrestS(i, 1) >= 0 Then inum1 = inum1 + 1
+            NrestS(i, 2) = Val(Dtx.Rows(inow)(2))
             For idim = 1 To jend
                 j = 2 * idim + 1
                 JdirectS(i, idim) = Val(Dtx.Rows(inow)(j))
@@ -226,20 +226,20 @@ Public Class ElMa3DDat2
             Dim Nrest0(NboundS, 2) As Integer
             Dim Jdirect0(NboundS, 4) As Integer, Vdirect0(NboundS, 4) As Single
             For i = 1 To NboundS
-                Nrest0(i, 1) = ElMa3DCom.NrestS(i, 1)
-                Nrest0(i, 2) = ElMa3DCom.NrestS(i, 2)
+                Nrest0(i, 1) = NrestS(i, 1)
+                Nrest0(i, 2) = NrestS(i, 2)
                 For idim = 1 To jend
                     Jdirect0(i, idim) = JdirectS(i, idim)
                     Vdirect0(i, idim) = VdirectS(i, idim)
                 Next idim
             Next i
-            ReDim ElMa3DCom.NrestS(inum1, 2), JdirectS(inum1, 4), VdirectS(inum1, 4)
+            ReDim NrestS(inum1, 2), JdirectS(inum1, 4), VdirectS(inum1, 4)
             inum1 = 0
             For i = 1 To NboundS
                 If Nrest0(i, 1) >= 0 Then
                     inum1 = inum1 + 1
-                    ElMa3DCom.NrestS(inum1, 1) = Nrest0(i, 1)
-                    ElMa3DCom.NrestS(inum1, 2) = Nrest0(i, 2)
+                    NrestS(inum1, 1) = Nrest0(i, 1)
+                    NrestS(inum1, 2) = Nrest0(i, 2)
                     For idim = 1 To jend
                         JdirectS(inum1, idim) = Jdirect0(i, idim)
                         VdirectS(inum1, idim) = Vdirect0(i, idim)
@@ -393,7 +393,7 @@ Public Class ElMa3DDat2
                         buf = Str(i)
                     Case 1
                         ' A material number of 0 is shown as 1, so the next store saves it as 1.
-                        j1 = ElMa3DCom.NumMat(i) : If j1 = 0 Then j1 = 1
+                        j1 = NumMat(i) : If j1 = 0 Then j1 = 1
                         buf = Str(j1)
                     Case Else
                         buf = Str(NNelem(i, j - 1))
@@ -436,7 +436,7 @@ Public Class ElMa3DDat2
         Label3.Text = "節点番号に-1を入力すると、その行を削除・前詰めします。"
 
         Call ButtonDisp(1)
-        dtNew.MinimumCapacity = ElMa3DCom.NelecP
+        dtNew.MinimumCapacity = NelecP
         dtNew.Columns.Add("負荷番号", GetType(String))
         dtNew.Columns.Add("節点番号", GetType(String))
         dtNew.Columns.Add("電荷", GetType(String))
@@ -617,7 +617,7 @@ Public Class ElMa3DDat2
             drow = dtNew.NewRow
             For j = 0 To 2
                 If j = 0 Then buf = Str(i)
-                If j > 0 Then buf = Str(ElMa3DCom.DataMat(i, j))
+                If j > 0 Then buf = Str(DataMat(i, j))
                 drow(j) = buf
             Next j
             dtNew.Rows.Add(drow)
@@ -648,7 +648,7 @@ Public Class ElMa3DDat2
             drow = dtNew.NewRow
             For j = 0 To 2
                 If j = 0 Then buf = Str(i)
-                If j > 0 Then buf = Str(ElMa3DCom.DataMat(i, j))
+                If j > 0 Then buf = Str(DataMat(i, j))
                 drow(j) = buf
             Next j
             dtNew.Rows.Add(drow)
@@ -665,7 +665,7 @@ Public Class ElMa3DDat2
         For idat = 1 To Nmat
             inow = idat - 1
             For i = 1 To 2
-                ElMa3DCom.DataMat(idat, i) = Val(Dtx.Rows(inow)(i))
+                DataMat(idat, i) = Val(Dtx.Rows(inow)(i))
             Next i
         Next idat
     End Sub
@@ -675,7 +675,7 @@ Public Class ElMa3DDat2
         For idat = 1 To Nmat
             inow = idat - 1
             For i = 1 To 2
-                ElMa3DCom.DataMat(idat, i) = Val(Dtx.Rows(inow)(i))
+                DataMat(idat, i) = Val(Dtx.Rows(inow)(i))
             Next i
         Next idat
     End Sub
@@ -695,7 +695,7 @@ Public Class ElMa3DDat2
         For i = 1 To Nmat
             Dim drow As DataRow
             drow = dtNew.NewRow
-            drow(0) = Str(i) : drow(1) = Str(ElMa3DCom.NMdiv(i))
+            drow(0) = Str(i) : drow(1) = Str(NMdiv(i))
             dtNew.Rows.Add(drow)
         Next i
         Dtx.Columns.Clear()
@@ -717,23 +717,23 @@ Public Class ElMa3DDat2
         If Nmax > NMdivMax Then
             ReDim R0(Nmat, NMdivMax), B0(Nmat, NMdivMax)
             For i = 1 To Nmat
-                j1 = ElMa3DCom.NMdiv(i)
+                j1 = NMdiv(i)
                 For j = 0 To j1
-                    R0(i, j) = ElMa3DCom.Rmyu(i, j) : B0(i, j) = ElMa3DCom.BMat(i, j)
+                    R0(i, j) = Rmyu(i, j) : B0(i, j) = BMat(i, j)
                 Next j
             Next i
-            ReDim ElMa3DCom.Rmyu(Nmat, Nmax), ElMa3DCom.BMat(Nmat, Nmax)
+            ReDim Rmyu(Nmat, Nmax), BMat(Nmat, Nmax)
             For i = 1 To Nmat
-                j1 = ElMa3DCom.NMdiv(i)
+                j1 = NMdiv(i)
                 For j = 0 To j1
-                    ElMa3DCom.Rmyu(i, j) = R0(i, j) : ElMa3DCom.BMat(i, j) = B0(i, j)
+                    Rmyu(i, j) = R0(i, j) : BMat(i, j) = B0(i, j)
                 Next j
             Next i
         End If
         ' NMdiv is updated only after the copy because the copy loops use the old counts as
         ' bounds.
         For i = 1 To Nmat
-            ElMa3DCom.NMdiv(i) = Ntemp(i)
+            NMdiv(i) = Ntemp(i)
         Next i
         ' NMdivMax takes the new maximum even when it is lower, while the arrays keep their
         ' earlier width.
@@ -954,9 +954,9 @@ Public Class ElMa3DDat2
                         If jpoint <= iheader And jpoint > 0 Then
                             Select Case jpoint
                                 Case 1
-                                    ElMa3DCom.NrestS(inow, 1) = Val(ival2(j))
+                                    NrestS(inow, 1) = Val(ival2(j))
                                 Case 2
-                                    ElMa3DCom.NrestS(inow, 2) = Val(ival2(j))
+                                    NrestS(inow, 2) = Val(ival2(j))
                                 Case Else
                                     ' Face rows have one extra leading column, so the column is
                                     ' shifted down by one before the same mapping. Column 5 gives
@@ -1006,9 +1006,9 @@ Public Class ElMa3DDat2
                         jpoint = jstart + j
                         Select Case jpoint
                             Case 1
-                                ElMa3DCom.KelecP(inow) = Val(ival2(j))
+                                KelecP(inow) = Val(ival2(j))
                             Case 2
-                                ElMa3DCom.QelecP(inow) = Val(ival2(j))
+                                QelecP(inow) = Val(ival2(j))
                         End Select
                     Next j
                 Next i
@@ -1371,7 +1371,7 @@ Public Class ElMa3DDat2
                         For i = i1 To i2
                             ' The face number and pairs are copied. The element number of each
                             ' target row is kept.
-                            ElMa3DCom.NrestS(i, 2) = ElMa3DCom.NrestS(i0, 2)
+                            NrestS(i, 2) = NrestS(i0, 2)
                             For k = 1 To kbuf
                                 JdirectS(i, k) = JdirectS(i0, k)
                                 VdirectS(i, k) = VdirectS(i0, k)
