@@ -12,8 +12,8 @@ Public Class ElMa3DCal4
     End Sub
 
     ''' <summary>
-    ''' Result file writer, opened by ResFile1U and closed at the end of Load. Every ResFile and
-    ''' force routine must run between the two.
+    ''' Result file writer, opened by ResFile1U and closed at the end of the Shown handler. Every
+    ''' ResFile and force routine must run between the two.
     ''' </summary>
     Dim SwK As IO.StreamWriter
     Dim NBvar As Integer
@@ -2112,7 +2112,7 @@ Public Class ElMa3DCal4
             ' Rounded up to tenths of a GB. Example: 2.34E9 gives 23.4, then 24/10 = 2.4.
             fr = fneed / 100000000.0
             fneed = (Int(fr) + 1) / 10
-            ' End terminates the whole process at once without returning to Load.
+            ' End terminates the whole process at once without returning to the Shown handler.
             MsgBox("バンド幅が大き過ぎるため、配列変数のメモリーが足りません！" + vbCrLf + "バンドマトリックス法で必要な空きメモリー容量は約" + Str(fneed) + "ＧＢです。", , "メモリー不足")
             End
         ElseIf KindField = 3 Then
@@ -2464,7 +2464,7 @@ Public Class ElMa3DCal4
 
     ''' <summary>
     ''' Writes Neff, the stored band width and their product. For eddy currents mb is the full width
-    ''' passed in from Load.
+    ''' passed in from the Shown handler.
     ''' </summary>
     Private Sub ResFile2(ByVal mb As Integer)
         Dim stra As String
@@ -2927,7 +2927,7 @@ Public Class ElMa3DCal4
     ''' Forward elimination on the symmetric band without pivoting, so each diagonal Tk(j,1) must be
     ''' nonzero when it is reached. Tk rows keep their unscaled values while Tf(j) is divided by the
     ''' diagonal; Solver2 matches this by dividing its sum by Tk(kx,1). The last row is left for
-    ''' Load to divide.
+    ''' the Shown handler to divide.
     ''' </summary>
     Private Sub Solver1(ByVal mb As Integer, ByVal nx As Integer)
         Dim strd, stra As String
@@ -3015,7 +3015,7 @@ Public Class ElMa3DCal4
     ''' <summary>
     ''' Forward elimination on the full band without row exchanges; a zero diagonal stops the
     ''' program. Row i right of the diagonal is divided by the diagonal, and so is Tf(i). Tk(i, mb)
-    ''' itself is not scaled, and for the last row Load divides by it.
+    ''' itself is not scaled, and for the last row the Shown handler divides by it.
     ''' </summary>
     Public Sub Solver1A(ByVal mb As Integer, ByVal nx As Integer)
         Dim strd, stra As String
@@ -3557,7 +3557,7 @@ Public Class ElMa3DCal4
 
     End Sub
 
-    Private Sub ElMa3DCal4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub ElMa3DCal4_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Dim janako, dum, stra, strc, strn As String
         Dim i, j, k, jx, mb, mh, iter, kt, ld, mx, nbx As Integer
         Dim le, Fvalue1, ela, NKmaxS As Single
