@@ -26,7 +26,7 @@ Public Class ElMa3DMenu
     Private Sub UFileAOpen(ByVal i As Integer)
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore = 7 Then Exit Sub
+        If DataStore = MsgBoxResult.No Then Exit Sub
         Fm = UFileA(i)
         InOut = 0
         Dim aa As New AnalDat6
@@ -93,9 +93,9 @@ Public Class ElMa3DMenu
     Private Sub MenuCal0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuCal0.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        ' The calculation form opens only when DataStoreCheck leaves DataStore other than 7.
+        ' The calculation form opens only when DataStoreCheck does not return MsgBoxResult.No.
         ' KindBatch 0 here and 1 in MenuCalB select single or batch runs.
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             KindBatch = 0
             Dim aa As New ElMa3DCalc
             aa.Show()
@@ -105,7 +105,7 @@ Public Class ElMa3DMenu
     Private Sub MenuContour_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuContour.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             ' KindPost 1 to 4 follows the order of the post-processing submenu: contour, vector,
             ' rounding, main values. ElMa3DPost is shared by all four.
             KindPost = 1
@@ -117,7 +117,7 @@ Public Class ElMa3DMenu
     Private Sub MenuVector_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuVector.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             KindPost = 2
             Dim aa As New ElMa3DPost
             aa.Show()
@@ -127,7 +127,7 @@ Public Class ElMa3DMenu
     Private Sub MenuPostM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuPostM.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             KindPost = 3
             Dim aa As New ElMa3DPost
             aa.Show()
@@ -137,7 +137,7 @@ Public Class ElMa3DMenu
     Private Sub MenuPostKD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuPostKD.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             KindPost = 4
             Dim aa As New ElMa3DPost
             aa.Show()
@@ -148,8 +148,8 @@ Public Class ElMa3DMenu
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
         ' End stops the process at once, so FormClosing handlers and Dispose of open forms do not
-        ' run. It is reached only when DataStoreCheck leaves DataStore other than 7.
-        If DataStore <> 7 Then
+        ' run. It is reached only when DataStoreCheck does not return MsgBoxResult.No.
+        If DataStore <> MsgBoxResult.No Then
             End
         End If
     End Sub
@@ -157,7 +157,7 @@ Public Class ElMa3DMenu
     Private Sub MenuFile0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuFile0.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             InOut = 0
             Dim aa As New AnalDat6
             aa.Show()
@@ -231,7 +231,7 @@ Public Class ElMa3DMenu
     Private Sub MenuFile12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuFile12.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             Dim aa As New X3Dout
             aa.Show()
         End If
@@ -266,7 +266,7 @@ Public Class ElMa3DMenu
     Private Sub MenuVolume_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuVolume.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             Dim aa As New ElMa3DVol
             aa.Show()
         End If
@@ -310,7 +310,7 @@ Public Class ElMa3DMenu
     Private Sub MenuCalB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuCalB.Click
         Dim DataStore As Integer
         DataStoreCheck(DataStore)
-        If DataStore <> 7 Then
+        If DataStore <> MsgBoxResult.No Then
             KindBatch = 1
             Dim aa As New ElMa3DCalB
             aa.Show()
