@@ -1051,8 +1051,7 @@ Public Class ElMa3DDraw
                     KeyCtrl = 0
                 Else
                     posi = MsgBox("選択領域を拡大しますか？", MsgBoxStyle.YesNo, "画像の拡大")
-                    ' 6 is the Yes result of MsgBox.
-                    If posi = 6 Then
+                    If posi = MsgBoxResult.Yes Then
                         ' Snapshot so that the previous range and flags can be put back if
                         ' ElemSearch finds no element.
                         Dim kdrawPrev(Nelem) As Integer

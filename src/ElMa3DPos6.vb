@@ -1184,8 +1184,7 @@ Public Class ElMa3DPos6
                 dxy2 = Xmouse(2)
                 dxy4 = Ymouse(2)
                 ks1 = MsgBox("選択領域を拡大しますか？", vbYesNo, "画像の拡大")
-                ' 6 is the MsgBox result for Yes.
-                If ks1 = 6 Then
+                If ks1 = MsgBoxResult.Yes Then
                     Xmouse(1) = (dxy1 - Xmove) / DrawRatio
                     Ymouse(1) = (dxy3 - Ymove) / DrawRatio
                     Xmouse(2) = (dxy2 - Xmove) / DrawRatio
