@@ -1167,8 +1167,8 @@ Public Class ElMa3DDraw
     End Sub
 
     Private Sub ElMa3DDraw_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        ' 27 is Escape, which clears the right-click selection.
-        If AscW(e.KeyChar) = 27 And KmouseElem > 0 Then
+        ' Escape clears the right-click selection.
+        If AscW(e.KeyChar) = Keys.Escape And KmouseElem > 0 Then
             KmouseElem = 0
             Call ReDrawExe()
         End If
