@@ -2639,7 +2639,7 @@ Module ElMa3DCom
         Dim csp, cms As String
 
         ' Messages are joined with CR LF; kind > 0 appends the note that checking was cut short.
-        csp = Chr(13) & Chr(10)
+        csp = vbCrLf
         cms = ""
         For i = 1 To num
             cms &= abuf(i) & csp

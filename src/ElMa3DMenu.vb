@@ -74,8 +74,7 @@ Public Class ElMa3DMenu
 
     Private Sub ElMa3DMenu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         DirOpen = System.Windows.Forms.Application.StartupPath
-        ' Cr holds CR followed by LF, the Windows line break.
-        Cr = ChrW(13) + ChrW(10)
+        Cr = vbCrLf
         ' All three options default to 1 first, so any entry OptFileIn leaves unchanged stays on.
         For i As Integer = 1 To 3
             Koption(i) = 1
