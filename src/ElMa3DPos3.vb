@@ -483,10 +483,10 @@ Public Class ElMa3DPos3
     ''' </summary>
     Private Sub ElemDraw(ByRef gr As Graphics, ByVal kstart As Integer, ByVal kend As Integer, ByVal ndiv As Integer, ByVal zhigh As Single, ByVal zlow As Single)
         Dim i, j, idiv, iside, ks1, ks2, kss1, icc As Integer
-        Dim kc As Integer = Nothing
+        Dim kc As Integer
         Dim ict, ksb, ksb2, kvx As Integer
         Dim ist, ien As Integer
-        Dim istd As Integer = Nothing
+        Dim istd As Integer
         Dim color1 As Color
         Dim icd, icn As Integer
         Dim icmax As Integer
@@ -1395,9 +1395,9 @@ Public Class ElMa3DPos3
         Dim kd As Integer = 1
         Dim kk1, w2 As Integer
         Dim rad, ik, xmp, xcen, ycen, zaxis As Single
-        Dim xs As Single = Nothing
-        Dim ydr As Single = Nothing
-        Dim yd As Single = Nothing
+        Dim xs As Single
+        Dim ydr As Single
+        Dim yd As Single
         Dim kt As Single
         Dim ps1 As New Pen(Color.Purple)
         ps1.Width = 3.0!
